@@ -1340,12 +1340,7 @@ Public Class FormRasterPS
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
-        '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        ' The undo copy is taken before the dialog, so pubimg is replaced even when the dialog is
-        ' cancelled. Twirl, Ripple and Sphere use the same order.
-        pubimg = bmp_result.Clone
 
         '----- Transformation
         pubWinPar.Text = "Geometric Translation"
@@ -1383,6 +1378,11 @@ Public Class FormRasterPS
 
         transVal1 = Val(pubWinPar.TextBoxPar1.Text)
         transVal2 = Val(pubWinPar.TextBoxPar2.Text)
+
+        '----- Original sichern
+        ' Taken after the dialog, so discarding it keeps the previous undo image.
+        bmp_result = bmp_input.Clone
+        pubimg = bmp_result.Clone
 
         pubCalcType = 3
 
@@ -1633,9 +1633,11 @@ Public Class FormRasterPS
 
             ' pubActiveFunc tells MouseUp which handler to call back and how many clicks to wait
             ' for. pubpick_count restarts at 0 so the source/target alternation starts with a
-            ' source point.
+            ' source point, and both lists are emptied so the round reads only its own clicks.
             pubActiveFunc = 1
             pubpick_count = 0
+            pubpick_points1.Clear()
+            pubpick_points2.Clear()
 
             Exit Sub
         End If
@@ -1698,6 +1700,8 @@ Public Class FormRasterPS
 
             pubActiveFunc = 2
             pubpick_count = 0
+            pubpick_points1.Clear()
+            pubpick_points2.Clear()
 
             Exit Sub
         End If
@@ -1744,12 +1748,12 @@ Public Class FormRasterPS
                                                        ByVal e As System.EventArgs) _
                                                        Handles BilinearMappingToolStripMenuItem.Click
 
+        Dim geoInterp As RPSgeoInterp.PixelInterpolator
+        Dim geoMapping As RPSgeoMapping.BilinearMapping
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim p1, p2, p3, p4, q1, q2, q3, q4 As Point2Ddbl
         Dim bmp_input As Bitmap
         Dim bmp_result As Bitmap
-
-        MsgBox("not implemented", MsgBoxStyle.Information, "Matrix Library needed")
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
@@ -1759,6 +1763,8 @@ Public Class FormRasterPS
 
             pubActiveFunc = 3
             pubpick_count = 0
+            pubpick_points1.Clear()
+            pubpick_points2.Clear()
 
             Exit Sub
         End If
@@ -1779,6 +1785,26 @@ Public Class FormRasterPS
         bmp_result = bmp_input.Clone
         pubimg = bmp_result.Clone
 
+        pubCalcType = 3
+
+        '----- Transformation
+        displayState(0, "Bilinear Mapping")
+
+        Application.DoEvents()
+
+        geoMapping = New RPSgeoMapping.BilinearMapping(0, 0, 0, 0, 0, 0, 0, 0, True)
+        geoMapping.makeMapping(p1, p2, p3, p4, q1, q2, q3, q4)
+        geoInterp = New RPSgeoInterp.BicubicInterpolator(0.5)
+        imgResult = geoMapping.applyTo(bmp_input, geoInterp)
+
+        If imgResult.ans = True Then
+            displayState(1, "Bilinear Mapping")
+        Else
+            displayState(-1, "Bilinear Mapping")
+        End If
+
+        PictureBoxImage.Image = imgResult.img
+
     End Sub
 
     Private Sub TwirlMappingToolStripMenuItem_Click(ByVal sender As System.Object, _
@@ -1796,10 +1822,7 @@ Public Class FormRasterPS
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
-        '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
 
         '----- Transformation
         pubWinPar.Text = "Twirl Mapping"
@@ -1846,6 +1869,10 @@ Public Class FormRasterPS
         twirlRadius = Val(pubWinPar.TextBoxPar3.Text)
         twirlAngle = Val(pubWinPar.TextBoxPar4.Text)
 
+        '----- Original sichern
+        bmp_result = bmp_input.Clone
+        pubimg = bmp_result.Clone
+
         pubCalcType = 3
 
         displayState(0, "Twirl Mapping")
@@ -1882,10 +1909,7 @@ Public Class FormRasterPS
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
-        '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
 
         '----- Transformation
         pubWinPar.Text = "Ripple Mapping"
@@ -1928,6 +1952,10 @@ Public Class FormRasterPS
         rippleAmplX = Val(pubWinPar.TextBoxPar3.Text)
         rippleAmplY = Val(pubWinPar.TextBoxPar4.Text)
 
+        '----- Original sichern
+        bmp_result = bmp_input.Clone
+        pubimg = bmp_result.Clone
+
         pubCalcType = 3
 
         displayState(0, "Ripple Mapping")
@@ -1965,10 +1993,7 @@ Public Class FormRasterPS
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
-        '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
 
         '----- Transformation
         pubWinPar.Text = "Sphere Mapping"
@@ -2011,6 +2036,10 @@ Public Class FormRasterPS
 
         sphereRadius = Val(pubWinPar.TextBoxPar3.Text)
         sphereRefractIndex = Val(pubWinPar.TextBoxPar4.Text)
+
+        '----- Original sichern
+        bmp_result = bmp_input.Clone
+        pubimg = bmp_result.Clone
 
         pubCalcType = 3
 

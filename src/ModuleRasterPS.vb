@@ -312,11 +312,8 @@ Module ModuleRasterPS
                 std(ntel) = Math.Sqrt(ta_old(ntel))
 
                 For i = 0 To amax
-                    If channel <= 15 Then
-                        ihist(ntel, i) = ihst(i) / nbtot
-                    Else
-                        ihist(ntel, i) = ihst(i) / amax / nbtot
-                    End If
+                    ' The share of bin i in all pixels.
+                    ihist(ntel, i) = HA(i, ntel) / nbtot
                     ' Empty bins get 1e-10 so the logarithm below never sees 0.
                     If ihist(ntel, i) = 0 Then ihist(ntel, i) = 0.0000000001
                 Next i
@@ -330,17 +327,17 @@ Module ModuleRasterPS
                     If channel <= 15 Then
                         tb = i
                     Else
-                        tb = i / amax
+                        tb = i / BN
                     End If
-                    Ex(ntel) += (tb - mean(ntel)) ^ 3 * ihist(ntel, i)
-                    Sc(ntel) += (tb - mean(ntel)) ^ 4 * ihist(ntel, i) - 3
+                    Sc(ntel) += (tb - mean(ntel)) ^ 3 * ihist(ntel, i)
+                    Ex(ntel) += (tb - mean(ntel)) ^ 4 * ihist(ntel, i)
                     ' Log base 2 is taken as ln p / ln 2, so entropy is in bits.
                     If ihist(ntel, i) > 0 Then En(ntel) -= ihist(ntel, i) * Math.Log(ihist(ntel, i)) / Math.Log(2)
                 Next
                 ' A channel holding one constant value has std 0, and this division gives a
                 ' non-finite number.
-                Ex(ntel) = Ex(ntel) / std(ntel) ^ 3
-                Sc(ntel) = Sc(ntel) / ta_old(ntel) ^ 2
+                Sc(ntel) = Sc(ntel) / std(ntel) ^ 3
+                Ex(ntel) = Ex(ntel) / ta_old(ntel) ^ 2 - 3
             Next
 
 
@@ -2508,13 +2505,13 @@ Module ModuleRasterPS
 
                 Next ctr_col
 
-                intVals(0) = 0 : intVals(1) = 0 : intVals(2) = 0
-
-                ' If any channel falls outside 0..255, all three channels stay 0. The negative
-                ' lobes of the kernel can push sums past either end near strong edges.
-                If (valI(0) >= 0) And (valI(1) >= 0) And (valI(2) >= 0) And (valI(0) <= 255) And (valI(1) <= 255) And (valI(2) <= 255) Then
-                    intVals(0) = Int(valI(0)) : intVals(1) = Int(valI(1)) : intVals(2) = Int(valI(2))
-                End If
+                ' Each channel is clamped to 0..255 on its own. The negative lobes of the kernel
+                ' can push sums past either end near strong edges.
+                For intCtr = 0 To 2
+                    If valI(intCtr) > 255 Then valI(intCtr) = 255
+                    If valI(intCtr) < 0 Then valI(intCtr) = 0
+                    intVals(intCtr) = Int(valI(intCtr))
+                Next intCtr
 
                 interpolatedColor = Color.FromArgb(intVals(0), intVals(1), intVals(2))
                 Return interpolatedColor
@@ -2596,8 +2593,7 @@ Module ModuleRasterPS
 
                 intVals(0) = 0 : intVals(1) = 0 : intVals(2) = 0
 
-                ' The same rule as the bicubic case: any channel outside 0..255 leaves all three
-                ' at 0.
+                ' Unlike the bicubic case, any channel outside 0..255 leaves all three at 0.
                 If (valI(0) >= 0) And (valI(1) >= 0) And (valI(2) >= 0) And (valI(0) <= 255) And (valI(1) <= 255) And (valI(2) <= 255) Then
                     intVals(0) = Int(valI(0)) : intVals(1) = Int(valI(1)) : intVals(2) = Int(valI(2))
                 End If
@@ -3053,30 +3049,29 @@ Module ModuleRasterPS
             End Sub
 
             ''' <summary>
-            ''' The x coefficients come from the X values of P1..P4 and the y coefficients from the
-            ''' Y values of Q1..Q4. The unit square corners (0,0), (1,0), (1,1), (0,1) go to corners
-            ''' 1, 2, 3, 4; at (1,1) the x terms sum to x3.
+            ''' Takes P1..P4 to Q1..Q4: row i of M holds x, y, x·y and 1 of Pi, so M·a gives the X
+            ''' values and M·b the Y values of Q1..Q4. Like ProjectiveMapping.makeMapping, this also
+            ''' writes the coefficients into this instance.
             ''' </summary>
             Public Function makeMapping(ByVal P1 As Point2Ddbl, ByVal P2 As Point2Ddbl, ByVal P3 As Point2Ddbl, ByVal P4 As Point2Ddbl, _
                                         ByVal Q1 As Point2Ddbl, ByVal Q2 As Point2Ddbl, ByVal Q3 As Point2Ddbl, ByVal Q4 As Point2Ddbl) As BilinearMapping
-                Dim x1 As Double = P1.getX()
-                Dim x2 As Double = P2.getX()
-                Dim x3 As Double = P3.getX()
-                Dim x4 As Double = P4.getX()
-                Dim y1 As Double = Q1.getY()
-                Dim y2 As Double = Q2.getY()
-                Dim y3 As Double = Q3.getY()
-                Dim y4 As Double = Q4.getY()
+                Dim P() As Point2Ddbl = {P1, P2, P3, P4}
+                Dim Q() As Point2Ddbl = {Q1, Q2, Q3, Q4}
+                Dim M As Matrix(Of Double) = Matrix(Of Double).Build.Dense(4, 4)
+                Dim X As Vector(Of Double) = Vector(Of Double).Build.Dense(4)
+                Dim Y As Vector(Of Double) = Vector(Of Double).Build.Dense(4)
+                Dim i As Integer
 
-                Dim a1 As Double = x2 - x1
-                Dim a2 As Double = x4 - x1
-                Dim a3 As Double = x1 - x2 + x3 - x4
-                Dim a4 As Double = x1
+                For i = 0 To 3
+                    M(i, 0) = P(i).getX() : M(i, 1) = P(i).getY() : M(i, 2) = P(i).getX() * P(i).getY() : M(i, 3) = 1
+                    X(i) = Q(i).getX() : Y(i) = Q(i).getY()
+                Next i
 
-                Dim b1 As Double = y2 - y1
-                Dim b2 As Double = y4 - y1
-                Dim b3 As Double = y1 - y2 + y3 - y4
-                Dim b4 As Double = y1
+                Dim a As Vector(Of Double) = M.Solve(X)
+                Dim b As Vector(Of Double) = M.Solve(Y)
+
+                Me.a1 = a(0) : Me.a2 = a(1) : Me.a3 = a(2) : Me.a4 = a(3)
+                Me.b1 = b(0) : Me.b2 = b(1) : Me.b3 = b(2) : Me.b4 = b(3)
 
                 Return New BilinearMapping(a1, a2, a3, a4, b1, b2, b3, b4, False)
             End Function
