@@ -15,6 +15,7 @@ Public Class FormParameter
         Dim parEmpty(5) As Boolean
         Dim friC As Integer
         Dim parV(5) As Double
+        Dim parText() As String = {"", TextBoxPar1.Text, TextBoxPar2.Text, TextBoxPar3.Text, TextBoxPar4.Text, TextBoxPar5.Text}
 
         If TextBoxPar1.Text = "" Then parEmpty(1) = True
         If TextBoxPar2.Text = "" Then parEmpty(2) = True
@@ -37,9 +38,9 @@ Public Class FormParameter
         parV(5) = Val(TextBoxPar5.Text)
 
         For friC = 1 To parCount
-            ' Val yields 0 for unparseable text, so such input passes whenever 0 lies within the
-            ' limits.
-            If parV(friC) < parLim(friC, 1) Or parV(friC) > parLim(friC, 2) Then
+            ' Val yields 0 for unparseable text and 1 for "1,5", so such text is refused before
+            ' the limits are checked.
+            If Not pubIsNumber(parText(friC)) Or parV(friC) < parLim(friC, 1) Or parV(friC) > parLim(friC, 2) Then
                 MsgBox("Please enter " & friC.ToString & ". Parameter: " & parLim(friC, 1) & "..." & parLim(friC, 2), MsgBoxStyle.Information, "Wrong Input")
                 Exit Sub
             End If

@@ -119,7 +119,8 @@ Public Class FormRasterPS
         If res = Windows.Forms.DialogResult.Cancel Then Exit Sub
 
         '... convert RGB image from paletted/indexed
-        bmp = New Bitmap(filename)
+        ' Read from a copy in memory, so the file is not held open and can be saved over.
+        bmp = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(filename)))
 
         ' Matches the names of the indexed GDI+ formats (Format1bppIndexed, Format4bppIndexed,
         ' Format8bppIndexed). GDI+ cannot draw into these or call SetPixel on them, so they are
@@ -196,19 +197,19 @@ Public Class FormRasterPS
         If res = Windows.Forms.DialogResult.Cancel Then Exit Sub
 
         imgFormat = ImageFormat.Bmp
-        ' The comparison is case-sensitive, so only lower-case extensions are matched. Anything
-        ' else keeps the Bmp default set above.
-        If filename.Substring(filename.LastIndexOf(".")).CompareTo(".bmp") = 0 Then
+        ' The extension is compared in lower case, so ".PNG" matches too. Anything else keeps the
+        ' Bmp default set above.
+        If filename.Substring(filename.LastIndexOf(".")).ToLower.CompareTo(".bmp") = 0 Then
             imgFormat = ImageFormat.Bmp
-        ElseIf filename.Substring(filename.LastIndexOf(".")).CompareTo(".gif") = 0 Then
+        ElseIf filename.Substring(filename.LastIndexOf(".")).ToLower.CompareTo(".gif") = 0 Then
             imgFormat = ImageFormat.Gif
-        ElseIf filename.Substring(filename.LastIndexOf(".")).CompareTo(".jpg") = 0 Then
+        ElseIf filename.Substring(filename.LastIndexOf(".")).ToLower.CompareTo(".jpg") = 0 Then
             imgFormat = ImageFormat.Jpeg
-        ElseIf filename.Substring(filename.LastIndexOf(".")).CompareTo(".png") = 0 Then
+        ElseIf filename.Substring(filename.LastIndexOf(".")).ToLower.CompareTo(".png") = 0 Then
             imgFormat = ImageFormat.Png
-        ElseIf filename.Substring(filename.LastIndexOf(".")).CompareTo(".tif") = 0 Then
+        ElseIf filename.Substring(filename.LastIndexOf(".")).ToLower.CompareTo(".tif") = 0 Then
             imgFormat = ImageFormat.Tiff
-        ElseIf filename.Substring(filename.LastIndexOf(".")).CompareTo(".wmf") = 0 Then
+        ElseIf filename.Substring(filename.LastIndexOf(".")).ToLower.CompareTo(".wmf") = 0 Then
             imgFormat = ImageFormat.Wmf
         End If
 
@@ -350,7 +351,8 @@ Public Class FormRasterPS
         message = "0"
         colorType = 0
 
-        Do While (colorType < 1) Or (colorType > 3)
+        ' Text that Val would read only in part, such as "abc" or "0,5", is asked for again too.
+        Do While (colorType < 1) Or (colorType > 3) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Type in Color Weighting Type:" & _
                                vbCrLf & "(1) Equal" & _
                                vbCrLf & "(2) Television" & _
@@ -490,7 +492,7 @@ Public Class FormRasterPS
         ' of the other parameter loops play the same role.
         changeVal = 256
 
-        Do While (changeVal < -255) Or (changeVal > 255)
+        Do While (changeVal < -255) Or (changeVal > 255) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Type in Change Value (-255 ... 0 ... +255):", "Change Brightness", "32")
 
             ' CInt rounds halves to even: 12.5 gives 12 and 13.5 gives 14.
@@ -603,7 +605,7 @@ Public Class FormRasterPS
         message = "0"
         gammaVal = 0.0
 
-        Do While (gammaVal < 0.25) Or (gammaVal > 4.0)
+        Do While (gammaVal < 0.25) Or (gammaVal > 4.0) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Type in Gamma Value (0.25 ... 1.0 ... 4.0):", "Gamma Correction", "0.45")
 
             ' Val reads only '.' as the decimal separator, regardless of culture. "0,45" gives 0
@@ -652,7 +654,7 @@ Public Class FormRasterPS
 
         ' The check admits any integer from 1 to 256, not only the powers of two listed in the
         ' prompt.
-        Do While (quantType < 1) Or (quantType > 256)
+        Do While (quantType < 1) Or (quantType > 256) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Type in Number of Steps (256|128|64|32|16|8|4|2|1):", "Image Quantization", "8")
 
             quantType = CInt(Val(message))
@@ -698,7 +700,7 @@ Public Class FormRasterPS
         desaturVal = -1.0
 
         ' Both ends, 0.0 and 1.0, are accepted.
-        Do While (desaturVal < 0.0) Or (desaturVal > 1.0)
+        Do While (desaturVal < 0.0) Or (desaturVal > 1.0) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Type in Desaturation Factor (0.0 ... 0.5 ... 1.0):", "Image Desaturation", "0.5")
 
             desaturVal = Val(message)
@@ -846,7 +848,7 @@ Public Class FormRasterPS
         message = "0"
         shapenVal = 0.0
 
-        Do While (shapenVal < 0.25) Or (shapenVal > 4.0)
+        Do While (shapenVal < 0.25) Or (shapenVal > 4.0) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Type in Sharpening Factor (0.25 ... 1.0 ... 4.0):", "Edge Sharpening", "1.0")
 
             shapenVal = Val(message)
@@ -898,7 +900,7 @@ Public Class FormRasterPS
         message = "0"
         maskingVal = 0.0
 
-        Do While (maskingVal < 0.25) Or (maskingVal > 4.0)
+        Do While (maskingVal < 0.25) Or (maskingVal > 4.0) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Type in Sharpening Factor (0.25 ... 1.0 ... 4.0):", "Unsharp Masking", "2.0")
 
             maskingVal = Val(message)
@@ -1217,7 +1219,7 @@ Public Class FormRasterPS
         message = "0"
         filtElement = 0
 
-        Do While (filtElement < 1) Or (filtElement > 3)
+        Do While (filtElement < 1) Or (filtElement > 3) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Choose a Filter Element:" & _
                                vbCrLf & "(1) 4-Neighbourhood 3x3" & _
                                vbCrLf & "(2) 8-Neighbourhood 3x3" & _
@@ -1282,7 +1284,7 @@ Public Class FormRasterPS
         message = "0"
         filtElement = 0
 
-        Do While (filtElement < 1) Or (filtElement > 3)
+        Do While (filtElement < 1) Or (filtElement > 3) Or (message <> "" And Not pubIsNumber(message))
             message = InputBox("Choose a Filter Element:" & _
                                vbCrLf & "(1) 4-Neighbourhood 3x3" & _
                                vbCrLf & "(2) 8-Neighbourhood 3x3" & _
@@ -1462,9 +1464,7 @@ Public Class FormRasterPS
 
         Application.DoEvents()
 
-        ' The mapping receives the reciprocal factors: sx = 2.0 becomes 0.5 and sy = 0.5 becomes
-        ' 2.0.
-        geoMapping = New RPSgeoMapping.Scaling(1.0 / scaleVal1, 1.0 / scaleVal2)
+        geoMapping = New RPSgeoMapping.Scaling(scaleVal1, scaleVal2)
         geoInterp = New RPSgeoInterp.BicubicInterpolator(0.5)
         imgResult = geoMapping.applyTo(bmp_input, geoInterp)
 
@@ -1665,8 +1665,10 @@ Public Class FormRasterPS
 
         Application.DoEvents()
 
+        ' Built from the targets to the picked sources, as the True flag says, so that each target
+        ' pixel samples its source. Projective and Bilinear do the same.
         geoMapping = New RPSgeoMapping.AffineMapping(0, 0, 0, 0, 0, 0, True)
-        geoMapping.makeMapping(p1, p2, p3, q1, q2, q3)
+        geoMapping.makeMapping(q1, q2, q3, p1, p2, p3)
         geoInterp = New RPSgeoInterp.BicubicInterpolator(0.5)
         imgResult = geoMapping.applyTo(bmp_input, geoInterp)
 
@@ -1730,7 +1732,7 @@ Public Class FormRasterPS
         Application.DoEvents()
 
         geoMapping = New RPSgeoMapping.ProjectiveMapping(0, 0, 0, 0, 0, 0, 0, 0, True)
-        geoMapping.makeMapping(p1, p2, p3, p4, q1, q2, q3, q4)
+        geoMapping.makeMapping(q1, q2, q3, q4, p1, p2, p3, p4)
         geoInterp = New RPSgeoInterp.BicubicInterpolator(0.5)
         imgResult = geoMapping.applyTo(bmp_input, geoInterp)
 
@@ -1793,7 +1795,7 @@ Public Class FormRasterPS
         Application.DoEvents()
 
         geoMapping = New RPSgeoMapping.BilinearMapping(0, 0, 0, 0, 0, 0, 0, 0, True)
-        geoMapping.makeMapping(p1, p2, p3, p4, q1, q2, q3, q4)
+        geoMapping.makeMapping(q1, q2, q3, q4, p1, p2, p3, p4)
         geoInterp = New RPSgeoInterp.BicubicInterpolator(0.5)
         imgResult = geoMapping.applyTo(bmp_input, geoInterp)
 
@@ -2184,7 +2186,8 @@ Public Class FormRasterPS
         Dim p_picked As Point2Ddbl
 
         '----- Pick Points
-        p_picked = New Point2Ddbl(e.X, e.Y)
+        ' The scroll bar values give the image pixel under the view's corner, as in Paint.
+        p_picked = New Point2Ddbl(e.X + HScrollBar1.Value, e.Y + VScrollBar1.Value)
 
         ' Clicks alternate between the lists. Clicks 1, 3 and 5 are source points and clicks 2, 4
         ' and 6 are target points, giving the pairs p1/q1, p2/q2 and p3/q3.
@@ -2249,14 +2252,14 @@ Public Class FormRasterPS
         Dim i, x_, y_ As Integer
 
         For i = startIndex To pubpick_points1.Count - 1
-            x_ = Int(pubpick_points1.Item(i).getX())
-            y_ = Int(pubpick_points1.Item(i).getY())
+            x_ = Int(pubpick_points1.Item(i).getX()) - HScrollBar1.Value
+            y_ = Int(pubpick_points1.Item(i).getY()) - VScrollBar1.Value
             objgr_image.DrawEllipse(New Pen(Color.Magenta, 1), x_, y_, 1, 1)
         Next
 
         For i = startIndex To pubpick_points2.Count - 1
-            x_ = Int(pubpick_points2.Item(i).getX())
-            y_ = Int(pubpick_points2.Item(i).getY())
+            x_ = Int(pubpick_points2.Item(i).getX()) - HScrollBar1.Value
+            y_ = Int(pubpick_points2.Item(i).getY()) - VScrollBar1.Value
             objgr_image.DrawEllipse(New Pen(Color.Cyan, 1), x_, y_, 1, 1)
         Next
 

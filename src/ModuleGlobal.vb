@@ -21,6 +21,14 @@ Module ModuleGlobal
     Public pubpick_done As Boolean = False          ' wird auf true gesetzt nach dem Ausführen des button_pickpoints --> dann kann die eigentliche Aktionsschaltfläche enabled werden
 
     ''' <summary>
+    ''' True when text is one plain number with '.' as decimal separator, as Val reads it whole.
+    ''' Val itself gives 0 for "abc" and for "0,5".
+    ''' </summary>
+    Public Function pubIsNumber(ByVal text As String) As Boolean
+        Return Double.TryParse(text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Nothing)
+    End Function
+
+    ''' <summary>
     ''' Values start at 1, so pubCalcType at its default 0 matches no member until it is assigned.
     ''' </summary>
     Enum enumCalcType As Integer

@@ -100,7 +100,7 @@ Module ModuleRasterPS
             Dim paleteIndex As Integer
             ' Only the red component selects the entry; green and blue of c are not looked at.
             paleteIndex = Me.paletteIndex(c.R)
-            Dim bd As BitmapData = bmp.LockBits(New Rectangle(x, y, 1, 1), ImageLockMode.[ReadOnly], bmp.PixelFormat)
+            Dim bd As BitmapData = bmp.LockBits(New Rectangle(x, y, 1, 1), ImageLockMode.[ReadWrite], bmp.PixelFormat)
             Marshal.WriteByte(bd.Scan0, CByte(paleteIndex))
             bmp.UnlockBits(bd)
         End Sub
@@ -1395,12 +1395,13 @@ Module ModuleRasterPS
                     xdim = col.R * histo_obj.B / histo_obj.K
                     ' New value = cumulative count · 255 / pixel count. It never exceeds 255
                     ' because the cumulative count ends at w · h. Example: 40 of 100 pixels at or
-                    ' below this value give 40 · 255 / 100 = 102.
-                    a(1) = (hx(xdim, 1) * (histo_obj.K - 1)) / imax
+                    ' below this value give 40 · 255 / 100 = 102. The product is taken as Long,
+                    ' since an Integer overflows past about 8.4 million pixels.
+                    a(1) = (CLng(hx(xdim, 1)) * (histo_obj.K - 1)) / imax
                     xdim = col.G * histo_obj.B / histo_obj.K
-                    a(2) = (hx(xdim, 2) * (histo_obj.K - 1)) / imax
+                    a(2) = (CLng(hx(xdim, 2)) * (histo_obj.K - 1)) / imax
                     xdim = col.B * histo_obj.B / histo_obj.K
-                    a(3) = (hx(xdim, 3) * (histo_obj.K - 1)) / imax
+                    a(3) = (CLng(hx(xdim, 3)) * (histo_obj.K - 1)) / imax
 
                     colnew = Color.FromArgb(a(1), a(2), a(3))
                     If img.PixelFormat.ToString().EndsWith("Indexed") Then
@@ -1711,6 +1712,7 @@ Module ModuleRasterPS
                 Next x
             Next y
 
+            ifilter.Dispose()
             ergimg.ans = True : ergimg.img = img.Clone
             Return ergimg
 
@@ -1858,6 +1860,7 @@ Module ModuleRasterPS
                 Next x
             Next y
 
+            ifilter.Dispose()
             ergimg.ans = True : ergimg.img = img.Clone
             Return ergimg
         End Function
@@ -1954,6 +1957,7 @@ Module ModuleRasterPS
                 Next x
             Next y
 
+            ifilter.Dispose()
             ergimg.ans = True : ergimg.img = img.Clone
             Return ergimg
         End Function
@@ -2191,6 +2195,7 @@ Module ModuleRasterPS
                 Next x
             Next y
 
+            ifilter.Dispose()
             ergimg.ans = True : ergimg.img = img.Clone
             Return ergimg
 
@@ -2284,11 +2289,12 @@ Module ModuleRasterPS
 
                     For ys = (0 - (filsize / 2)) To (filsize / 2) Step 1
                         For xs = (0 - (filsize / 2)) To (filsize / 2) Step 1
+                            ' Cells weighted 0 lie outside the element and take no part.
+                            If hfil(ys + filsize / 2, xs + filsize / 2) = 0 Then Continue For
                             col = ifilter.GetPixel(x + xs, y + ys)
 
-                            ' Every cell of the window takes part, with its value shifted by
-                            ' Sign(type) times its weight. Cells weighted 0 enter unshifted, and
-                            ' cells weighted 1 move by one.
+                            ' Each cell of the element takes part with its value shifted by
+                            ' Sign(type) times its weight, so cells weighted 1 move by one.
                             flt(1) = Int(col.R) + Math.Sign(type) * (hfil(ys + filsize / 2, xs + filsize / 2))
                             flt(2) = Int(col.G) + Math.Sign(type) * (hfil(ys + filsize / 2, xs + filsize / 2))
                             flt(3) = Int(col.B) + Math.Sign(type) * (hfil(ys + filsize / 2, xs + filsize / 2))
@@ -2323,6 +2329,7 @@ Module ModuleRasterPS
                 Next x
             Next y
 
+            ifilter.Dispose()
             ergimg.ans = True : ergimg.img = img.Clone
             Return ergimg
         End Function
@@ -2591,12 +2598,12 @@ Module ModuleRasterPS
 
                 Next ctr_row
 
-                intVals(0) = 0 : intVals(1) = 0 : intVals(2) = 0
-
-                ' Unlike the bicubic case, any channel outside 0..255 leaves all three at 0.
-                If (valI(0) >= 0) And (valI(1) >= 0) And (valI(2) >= 0) And (valI(0) <= 255) And (valI(1) <= 255) And (valI(2) <= 255) Then
-                    intVals(0) = Int(valI(0)) : intVals(1) = Int(valI(1)) : intVals(2) = Int(valI(2))
-                End If
+                ' As in the bicubic case, each channel is clamped to 0..255 on its own.
+                For intCtr = 0 To 2
+                    If valI(intCtr) > 255 Then valI(intCtr) = 255
+                    If valI(intCtr) < 0 Then valI(intCtr) = 0
+                    intVals(intCtr) = Int(valI(intCtr))
+                Next intCtr
 
                 interpolatedColor = Color.FromArgb(intVals(0), intVals(1), intVals(2))
                 Return interpolatedColor
@@ -2642,10 +2649,9 @@ Module ModuleRasterPS
                 Dim imgmap As RPSgeoMapping.Mapping
 
                 Dim ergimg As Bitmap = img.Clone
-                ' getInverse here binds to Mapping.getInverse, which returns Me whether isInverse
-                ' is True or False. LinearMapping and AffineMapping declare their getInverse with
-                ' Overloads rather than Overrides, so this call never reaches them. The mapping
-                ' passed in must therefore already map output coordinates to source coordinates.
+                ' getInverse returns Me for a mapping flagged isInverse, which already maps output
+                ' coordinates to source coordinates. LinearMapping overrides it to invert a forward
+                ' mapping such as Translation; the other mappings must be built as inverse ones.
                 imgmap = getInverse()
                 ' The interpolator samples img itself rather than the clone, so writing result
                 ' pixels never disturbs the samples still to be read.
@@ -2831,7 +2837,9 @@ Module ModuleRasterPS
 
             End Function
 
-            Public Overloads Function getInverse() As Mapping
+            Public Overrides Function getInverse() As Mapping
+                ' A mapping that already takes output to source coordinates is used as it is.
+                If isInverse Then Return Me
                 Dim me2 As LinearMapping = Me
                 Dim inv As LinearMapping = New LinearMapping
                 inv = DirectCast(me2.duplicate(), LinearMapping)

@@ -8,7 +8,7 @@ Public Class GeoTests
     ''' of the input.
     ''' </summary>
     <Theory>
-    <InlineData("TranslationToolStripMenuItem", "5;5", 10, 10, 15, 15)>
+    <InlineData("TranslationToolStripMenuItem", "5;5", 15, 15, 10, 10)>
     <InlineData("ScalingToolStripMenuItem", "2.0;0.5", 10, 5, 5, 10)>
     <InlineData("TwirlMappingToolStripMenuItem", "", 20, 15, 20, 15)>
     <InlineData("RippleMappingToolStripMenuItem", "20;20;3;3", 0, 5, 3, 5)>
@@ -32,7 +32,7 @@ Public Class GeoTests
         answer("15")
         frm.RotationToolStripMenuItem.PerformClick()
 
-        assertWhiteInside(imageOf(frm), New RPSgeoMapping.Rotation(2 * Math.PI * 15 / 360))
+        assertWhiteInside(imageOf(frm), New RPSgeoMapping.Rotation(2 * Math.PI * 15 / 360).getInverse())
     End Sub
 
     <Fact>
@@ -42,7 +42,7 @@ Public Class GeoTests
         answer("10;20")
         frm.ShearToolStripMenuItem.PerformClick()
 
-        assertWhiteInside(imageOf(frm), New RPSgeoMapping.Shear(2 * Math.PI * 10 / 360, 2 * Math.PI * 20 / 360))
+        assertWhiteInside(imageOf(frm), New RPSgeoMapping.Shear(2 * Math.PI * 10 / 360, 2 * Math.PI * 20 / 360).getInverse())
     End Sub
 
     <Fact>
@@ -56,7 +56,7 @@ Public Class GeoTests
         pickPairs(frm, 5, 5, 8, 5, 20, 5, 23, 5, 5, 20, 8, 20)
         shifted = imageOf(frm)
         Assert.Equal("Geometric Affine-All done", frm.LabelState.Text)
-        Assert.Equal(src.GetPixel(13, 10), shifted.GetPixel(10, 10))
+        Assert.Equal(src.GetPixel(10, 10), shifted.GetPixel(13, 10))
 
         ' A second round whose pairs leave every point in place.
         answer("")
@@ -75,7 +75,24 @@ Public Class GeoTests
         pickPairs(frm, 10, 10, 13, 10, 30, 10, 33, 10, 30, 25, 33, 25, 10, 25, 13, 25)
 
         Assert.Equal("Projective Mapping done", frm.LabelState.Text)
-        Assert.True(near(src.GetPixel(18, 15), imageOf(frm).GetPixel(15, 15)))
+        Assert.True(near(src.GetPixel(15, 15), imageOf(frm).GetPixel(18, 15)))
+    End Sub
+
+    <Fact>
+    Public Sub PicksOnScrolledImageTakeImagePixels()
+        Dim img As Bitmap = newImage(800, 40, Color.Black)
+        Dim frm As FormRasterPS
+
+        Graphics.FromImage(img).FillRectangle(Brushes.White, 80, 0, 10, 40)
+        frm = openForm(img)
+        frm.HScrollBar1.Value = 80
+
+        ' Pairs that double the width from the view's left edge, where the white stripe starts.
+        answer("")
+        frm.AffineAllToolStripMenuItem.PerformClick()
+        pickPairs(frm, 0, 0, 0, 0, 10, 0, 20, 0, 0, 10, 0, 10)
+
+        Assert.True(near(Color.White, imageOf(frm).GetPixel(95, 20)))
     End Sub
 
     <Fact>
@@ -88,7 +105,7 @@ Public Class GeoTests
         pickPairs(frm, 10, 10, 10, 10, 30, 10, 30, 10, 30, 25, 26, 25, 10, 25, 14, 25)
 
         Assert.Equal("Bilinear Mapping done", frm.LabelState.Text)
-        Assert.False(samePixels(src, imageOf(frm)))
+        Assert.True(near(src.GetPixel(30, 25), imageOf(frm).GetPixel(26, 25)))
         frm.StepBackToolStripMenuItem.PerformClick()
         Assert.True(samePixels(src, imageOf(frm)))
     End Sub

@@ -198,6 +198,11 @@ Public Class JobTests
         ' 40 of 100 pixels at or below 10 give 40 · 255 / 100 = 102.
         Assert.Equal(Color.FromArgb(102, 102, 102), imageOf(frm).GetPixel(0, 0))
         Assert.Equal(Color.FromArgb(255, 255, 255), imageOf(frm).GetPixel(9, 9))
+
+        ' 2903 × 2901 pixels: the full count times 255 lies past the Integer range.
+        frm = openForm(newImage(2903, 2901, Color.FromArgb(200, 200, 200)))
+        frm.HistoEqualToolStripMenuItem.PerformClick()
+        Assert.Equal(Color.FromArgb(255, 255, 255), imageOf(frm).GetPixel(2902, 2900))
     End Sub
 
     <Fact>
@@ -257,6 +262,21 @@ Public Class JobTests
         Assert.Equal(middle, imageOf(frm).GetPixel(4, 4).R)
         Assert.Equal(neighbour, imageOf(frm).GetPixel(5, 4).R)
         Assert.Equal(0, answersLeft())
+    End Sub
+
+    <Fact>
+    Public Sub OpeningLeavesCornersOutsideElement()
+        Dim img As Bitmap = newImage(9, 9, Color.Black)
+        Dim frm As FormRasterPS
+
+        Graphics.FromImage(img).FillRectangle(Brushes.White, 3, 3, 3, 3)
+        frm = openForm(img)
+        answer("1")
+        frm.OpeningToolStripMenuItem.PerformClick()
+
+        ' Erosion with the 4-neighbourhood keeps only the middle; dilation grows it to a cross.
+        Assert.Equal(255, imageOf(frm).GetPixel(4, 3).R)
+        Assert.Equal(1, imageOf(frm).GetPixel(3, 3).R)
     End Sub
 
     ''' <summary>

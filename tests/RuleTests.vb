@@ -7,12 +7,12 @@ Imports System.Drawing.Imaging
 Public Class RuleTests
 
     <Fact>
-    Public Sub ParameterDialogRefusesEmptyAndOutOfLimitsFields()
+    Public Sub ParameterDialogRefusesEmptyOutOfLimitsAndNonNumberFields()
         Dim frm As FormRasterPS = openForm(gradientImage(40, 30))
         Dim src As Bitmap = imageOf(frm)
 
         ' Each refused Save shows a message and leaves the dialog open; Discard ends it.
-        answer(";5", "", "41;5", "", Nothing)
+        answer(";5", "", "41;5", "", "abc;5", "", "0,5;5", "", Nothing)
         frm.TranslationToolStripMenuItem.PerformClick()
 
         Assert.Equal(0, answersLeft())
@@ -40,7 +40,7 @@ Public Class RuleTests
     Public Sub PromptAsksAgainOutOfRange()
         Dim frm As FormRasterPS = openForm(newImage(4, 4, Color.FromArgb(200, 100, 50)))
 
-        answer("256", "-256", "-40")
+        answer("256", "-256", "4x", "-40")
         frm.ChangeBrightToolStripMenuItem.PerformClick()
 
         Assert.Equal(0, answersLeft())
