@@ -1209,7 +1209,6 @@ Public Class FormRasterPS
         Dim filtering As RPSfiltering = New RPSfiltering
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_filtered As Bitmap
         Dim filtElement As Integer
         Dim message As String
 
@@ -1241,8 +1240,7 @@ Public Class FormRasterPS
 
         '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_filtered = bmp_input.Clone
-        pubimg = bmp_filtered.Clone
+        pubimg = bmp_input.Clone
 
         '-----
         pubCalcType = 2
@@ -1274,7 +1272,6 @@ Public Class FormRasterPS
         Dim filtering As RPSfiltering = New RPSfiltering
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_filtered As Bitmap
         Dim filtElement As Integer
         Dim message As String
 
@@ -1304,8 +1301,7 @@ Public Class FormRasterPS
 
         '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_filtered = bmp_input.Clone
-        pubimg = bmp_filtered.Clone
+        pubimg = bmp_input.Clone
 
         '-----
         pubCalcType = 2
@@ -1336,7 +1332,6 @@ Public Class FormRasterPS
         Dim geoMapping As RPSgeoMapping.Translation
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
         Dim transVal1 As Double
         Dim transVal2 As Double
 
@@ -1383,8 +1378,7 @@ Public Class FormRasterPS
 
         '----- Original sichern
         ' Taken after the dialog, so discarding it keeps the previous undo image.
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1415,7 +1409,6 @@ Public Class FormRasterPS
         Dim geoMapping As RPSgeoMapping.Scaling
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
         Dim scaleVal1 As Double
         Dim scaleVal2 As Double
 
@@ -1453,10 +1446,9 @@ Public Class FormRasterPS
 
         '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
         ' Taken after the dialog, so cancelling keeps the previous undo image. Rotation and Shear
         ' use the same order.
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1486,7 +1478,6 @@ Public Class FormRasterPS
         Dim geoMapping As RPSgeoMapping.Rotation
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
         Dim rotateVal As Double
 
         If PictureBoxImage.Tag = "" Then Exit Sub
@@ -1518,8 +1509,7 @@ Public Class FormRasterPS
 
         '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1550,7 +1540,6 @@ Public Class FormRasterPS
         Dim geoMapping As RPSgeoMapping.Shear
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
         Dim shearVal1 As Double
         Dim shearVal2 As Double
 
@@ -1588,8 +1577,7 @@ Public Class FormRasterPS
 
         '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1621,7 +1609,6 @@ Public Class FormRasterPS
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim p1, p2, p3, q1, q2, q3 As Point2Ddbl
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
@@ -1655,8 +1642,7 @@ Public Class FormRasterPS
 
         '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1691,7 +1677,6 @@ Public Class FormRasterPS
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim p1, p2, p3, p4, q1, q2, q3, q4 As Point2Ddbl
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
@@ -1721,8 +1706,7 @@ Public Class FormRasterPS
 
         '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1755,7 +1739,6 @@ Public Class FormRasterPS
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim p1, p2, p3, p4, q1, q2, q3, q4 As Point2Ddbl
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
@@ -1784,8 +1767,7 @@ Public Class FormRasterPS
 
         '----- Original sichern
         bmp_input = PictureBoxImage.Image
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1817,7 +1799,6 @@ Public Class FormRasterPS
         Dim geoMapping As RPSgeoMapping.TwirlMapping
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
         Dim twirlAngle, twirlRadius As Double
         Dim twirlCenterX As Double
         Dim twirlCenterY As Double
@@ -1872,8 +1853,7 @@ Public Class FormRasterPS
         twirlAngle = Val(pubWinPar.TextBoxPar4.Text)
 
         '----- Original sichern
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1905,7 +1885,6 @@ Public Class FormRasterPS
         Dim geoMapping As RPSgeoMapping.RippleMapping
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
         Dim rippleLenX, rippleLenY As Double
         Dim rippleAmplX, rippleAmplY As Double
 
@@ -1955,8 +1934,7 @@ Public Class FormRasterPS
         rippleAmplY = Val(pubWinPar.TextBoxPar4.Text)
 
         '----- Original sichern
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 
@@ -1988,7 +1966,6 @@ Public Class FormRasterPS
         Dim geoMapping As RPSgeoMapping.SphereMapping
         Dim imgResult As RPSimgResult = New RPSimgResult
         Dim bmp_input As Bitmap
-        Dim bmp_result As Bitmap
         Dim sphereRadius, sphereRefractIndex As Double
         Dim sphereCenterX As Double
         Dim sphereCenterY As Double
@@ -2040,8 +2017,7 @@ Public Class FormRasterPS
         sphereRefractIndex = Val(pubWinPar.TextBoxPar4.Text)
 
         '----- Original sichern
-        bmp_result = bmp_input.Clone
-        pubimg = bmp_result.Clone
+        pubimg = bmp_input.Clone
 
         pubCalcType = 3
 

@@ -94,9 +94,6 @@ Module ModuleRasterPS
 
         Public Sub SetIndexedPixel(ByVal bmp As Bitmap, ByVal x As Integer, ByVal y As Integer, ByVal c As Color)
             'prepare index
-            Dim dist As Integer
-            Dim dSET As Integer = Int32.MaxValue
-            Dim indexSET As Integer = 0
             Dim paleteIndex As Integer
             ' Only the red component selects the entry; green and blue of c are not looked at.
             paleteIndex = Me.paletteIndex(c.R)
@@ -111,7 +108,7 @@ Module ModuleRasterPS
         ''' must hold 256 entries.
         ''' </summary>
         Public Sub preparePaletteIndex(ByVal bmp As Bitmap)
-            Dim r, g, b As Integer
+            Dim r, g As Integer
             Dim col As System.Drawing.Color
             Dim dr, dg, db As Integer
             Dim distance As Integer
@@ -212,7 +209,6 @@ Module ModuleRasterPS
             Dim ta_old(4) As Double
             Dim iw(2) As Integer
             Dim ihist(4, amax) As Double
-            Dim ihst(amax) As Integer
             Dim hmap, smin(4), smax(4) As Integer
             Dim nbtot As Integer
             Dim i, w, h, x, y, ntel As Integer
@@ -230,10 +226,6 @@ Module ModuleRasterPS
                 ' smin starts at the top and smax at the bottom so the first pixel replaces both.
                 smin(ntel) = amax : smax(ntel) = 0 : mean(ntel) = 0 : ta_old(ntel) = 0
             Next ntel
-
-            For i = 0 To amax
-                ihst(i) = i
-            Next i
 
             For y = 0 To h - 1
                 For x = 0 To w - 1
@@ -355,7 +347,7 @@ Module ModuleRasterPS
 
             Dim i, sw, oy, oyt, ntel, boxw As Integer
             Dim sbrush As New SolidBrush(Color.Black)
-            Dim stit, xs As String
+            Dim stit As String
 
 
             ' Out-of-range positions fall back to the top band.
@@ -421,8 +413,6 @@ Module ModuleRasterPS
             Next i
             If oyt = 0 Then Exit Sub
             For i = 0 To B - 1
-                Dim xsx As Integer = K / B * i
-                Dim ysx As Integer = 0
                 Dim boxh, box_x As Integer
                 box_x = K / B * i
                 ' Bar height in pixels: a count of 50 against a tallest of 200 gives 50 / 200 ·
@@ -453,7 +443,7 @@ Module ModuleRasterPS
             Dim ntel As Integer
             Dim sbrush As New SolidBrush(Color.Black)
             Dim stit As String
-            Dim xtxt, ylint, ylabs, oy As Integer
+            Dim xtxt, ylint, oy As Integer
 
             If pos < 1 Or pos > 3 Then pos = 1
             If channel = 0 Or channel = 4 Then
@@ -537,7 +527,6 @@ Module ModuleRasterPS
         ' #####################################################
         Public Sub plotImageInfo(ByVal objgr_result As Graphics, ByVal img As Bitmap)
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
             Dim iformat = img.PixelFormat.ToString()
@@ -710,7 +699,6 @@ Module ModuleRasterPS
             Dim red, green, blue As Double
             ' ---------------------------------------
             Dim vmax, vmin, delta, sm As Double
-            Dim pwr As Double
             Dim hue As Double
 
 
@@ -719,7 +707,6 @@ Module ModuleRasterPS
             Dim smallestColor, colorDifference As Double
             Dim HLS_hue, luminance, saturation As Double
             ' #################################
-            pwr = 255
             red = a(0) / amax : green = a(1) / amax : blue = a(2) / amax
 
             maxVal = Math.Max(red, Math.Max(green, blue))
@@ -840,7 +827,6 @@ Module ModuleRasterPS
             Dim ranz, i As Integer
             Dim cv(2) As Double
             Dim cvYUV(2, 2) As Double
-            Dim r_o, g_o, b_o As Integer : Dim r_a, g_a, b_a As Double
             Dim y, u, v As Double
 
             ranz = 2
@@ -849,8 +835,6 @@ Module ModuleRasterPS
             cvYUV(0, 0) = 0.299 : cvYUV(0, 1) = 0.587 : cvYUV(0, 2) = 0.114
             cvYUV(1, 0) = -0.147 : cvYUV(1, 1) = -0.289 : cvYUV(1, 2) = 0.436
             cvYUV(2, 0) = 0.615 : cvYUV(2, 1) = -0.515 : cvYUV(2, 2) = -0.1
-
-            r_o = a(0) : g_o = a(1) : b_o = a(2)
 
             y = 0
             For i = 0 To ranz
@@ -880,8 +864,7 @@ Module ModuleRasterPS
             Dim ranz, i As Integer
             Dim ergv(2) As Integer
             Dim cvYUV(2, 2) As Double
-            Dim r_o, g_o, b_o As Integer : Dim r_a, g_a, b_a As Double
-            Dim y, u, v As Double
+            Dim r_a, g_a, b_a As Double
 
             ranz = 2
 
@@ -889,8 +872,6 @@ Module ModuleRasterPS
             cvYUV(0, 0) = 1 : cvYUV(0, 1) = 0 : cvYUV(0, 2) = 1.14
             cvYUV(1, 0) = 1 : cvYUV(1, 1) = -0.395 : cvYUV(1, 2) = -0.581
             cvYUV(2, 0) = 1 : cvYUV(2, 1) = 2.032 : cvYUV(2, 2) = 0
-
-            y = a(0) : u = a(1) : v = a(2)
 
             r_a = 0
             For i = 0 To ranz
@@ -918,7 +899,6 @@ Module ModuleRasterPS
             Dim ranz, i As Integer
             Dim cv(2) As Double
             Dim cvYCbCr(2, 2) As Double
-            Dim r_o, g_o, b_o As Integer : Dim r_a, g_a, b_a As Double
             Dim y, cb, cr As Double
 
             ranz = 2
@@ -927,8 +907,6 @@ Module ModuleRasterPS
             cvYCbCr(0, 0) = 0.299 : cvYCbCr(0, 1) = 0.587 : cvYCbCr(0, 2) = 0.114
             cvYCbCr(1, 0) = -0.169 : cvYCbCr(1, 1) = -0.331 : cvYCbCr(1, 2) = 0.5
             cvYCbCr(2, 0) = 0.5 : cvYCbCr(2, 1) = -0.419 : cvYCbCr(2, 2) = -0.081
-
-            r_o = a(0) : g_o = a(1) : b_o = a(2)
 
             y = 0
             For i = 0 To ranz
@@ -958,8 +936,7 @@ Module ModuleRasterPS
             Dim ranz, i As Integer
             Dim ergv(2) As Integer
             Dim cvYCbCr(2, 2) As Double
-            Dim r_o, g_o, b_o As Integer : Dim r_a, g_a, b_a As Double
-            Dim y, cb, cr As Double
+            Dim r_a, g_a, b_a As Double
 
             ranz = 2
 
@@ -967,8 +944,6 @@ Module ModuleRasterPS
             cvYCbCr(0, 0) = 1 : cvYCbCr(0, 1) = 0 : cvYCbCr(0, 2) = 1.403
             cvYCbCr(1, 0) = 1 : cvYCbCr(1, 1) = -0.344 : cvYCbCr(1, 2) = -0.714
             cvYCbCr(2, 0) = 1 : cvYCbCr(2, 1) = 1.773 : cvYCbCr(2, 2) = 0
-
-            y = a(0) : cb = a(1) : cr = a(2)
 
             r_a = 0
             For i = 0 To ranz
@@ -1054,7 +1029,6 @@ Module ModuleRasterPS
             ' Slots 1 to 3 hold R, G and B; slot 0 is not used.
             Dim a(3) As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1104,7 +1078,6 @@ Module ModuleRasterPS
             Dim w As Double() = New Double(3) {}
             Dim gr As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim wx As Integer = img.Width
             Dim hy As Integer = img.Height
@@ -1162,7 +1135,6 @@ Module ModuleRasterPS
             Dim a(3) As Integer
             Dim gr As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1215,7 +1187,6 @@ Module ModuleRasterPS
             Dim a(3) As Integer
             Dim cn As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1272,7 +1243,6 @@ Module ModuleRasterPS
             Dim histo_obj As New RPShistogram
             Dim flgview As Boolean
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1342,11 +1312,10 @@ Module ModuleRasterPS
             Dim col, colnew As Color
             Dim a(3) As Integer
             Dim hx(,) As Integer
-            Dim cn, imax, xdim, hval, uw, ow As Integer
+            Dim cn, imax, xdim As Integer
             Dim flgview As Boolean
             Dim histo_obj As New RPShistogram
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1431,7 +1400,6 @@ Module ModuleRasterPS
             Dim pt(amax) As Integer
             Dim yi As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1491,12 +1459,9 @@ Module ModuleRasterPS
             Dim imgindexed As New RPSindexedImg
             Dim col, colnew As Color
             Dim a(3) As Integer
-            Dim y0, y1 As Double
             Dim pt(amax) As Integer
-            Dim yi, ansteps, colstart, colend, step_plus, color_step, val_b As Integer
-            Dim numFirst, numLast As Integer
+            Dim yi, ansteps, colstart, colend, color_step, val_b As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1584,7 +1549,6 @@ Module ModuleRasterPS
             Dim a(3) As Integer
             Dim gr, cn As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1655,7 +1619,6 @@ Module ModuleRasterPS
             Dim a(3) As Integer
             Dim i As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y, xx, yy As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1730,8 +1693,7 @@ Module ModuleRasterPS
             Dim a(3) As Integer
             Dim i As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
-            Dim x, y, xx, yy As Integer
+            Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
 
@@ -1740,7 +1702,7 @@ Module ModuleRasterPS
             Dim flt() As Integer = New Integer(3) {}
             Dim filsize, filscal As Integer
             Dim Hgauss3(2, 2), Hlaplace3(2, 2), Hgauss5(4, 4), Hlaplace5(4, 4), Hround3(2, 2) As Double
-            Dim u1, u2, v1, v2, xs, ys As Integer
+            Dim xs, ys As Integer
 
             If img.PixelFormat.ToString().EndsWith("Indexed") Then
                 MsgBox("Not possible for this Image Format", MsgBoxStyle.Information, "Incompatible Format")
@@ -1876,7 +1838,6 @@ Module ModuleRasterPS
             Dim a(3) As Integer
             Dim i As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
             Dim x, y, xx, yy As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
@@ -1971,9 +1932,8 @@ Module ModuleRasterPS
             Dim imgindexed As New RPSindexedImg
             Dim col, color_filter, colnew As Color
             Dim r As Integer
-            Dim a(3), flt() As Integer
+            Dim a(3) As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = imgFilter.PropertyItems
             Dim x, y As Integer
             Dim w As Integer = imgFilter.Width
             Dim h As Integer = imgFilter.Height
@@ -1987,7 +1947,6 @@ Module ModuleRasterPS
 
             ' ### original ############################
             If sfac < 0 Then sfac = 0
-            flt = New Integer(3) {}
             For y = 1 To h - 2
                 For x = 1 To w - 2
 
@@ -2028,10 +1987,9 @@ Module ModuleRasterPS
             Dim ergimg As New RPSimgResult
             Dim imgindexed As New RPSindexedImg
             Dim col, colnew, colfilter As Color
-            Dim i, r, vmax, x, y As Integer
-            Dim a(3), imgRGB(,,), flt() As Integer
+            Dim r, x, y As Integer
+            Dim a(3) As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = imgFilter.PropertyItems
             Dim w As Integer = imgFilter.Width
             Dim h As Integer = imgFilter.Height
 
@@ -2043,7 +2001,6 @@ Module ModuleRasterPS
 
             ' ### original ############################
             If sfac < 0 Then sfac = 0
-            flt = New Integer(3) {}
             For y = 1 To h - 2
                 For x = 1 To w - 2
 
@@ -2082,12 +2039,11 @@ Module ModuleRasterPS
             Dim ergimg As New RPSimgResult
             Dim imgindexed As New RPSindexedImg
             Dim col, colnew As Color
-            Dim a(3), angle(3), flt() As Integer
+            Dim a(3), angle(3) As Integer
 
             Dim i As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
-            Dim x, y, xx, yy As Integer
+            Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
 
@@ -2096,7 +2052,7 @@ Module ModuleRasterPS
             Dim acc(6) As Integer
             Dim filsize, filscal As Integer
             Dim HSOBEL_horizonMask(2, 2), Hsobel_verticalMask(2, 2), Hprewitt(2, 2) As Double
-            Dim u1, u2, v1, v2, xs, ys As Integer
+            Dim xs, ys As Integer
 
             If img.PixelFormat.ToString().EndsWith("Indexed") Then
                 MsgBox("Not possible for this Image Format", MsgBoxStyle.Information, "Incompatible Format")
@@ -2212,8 +2168,7 @@ Module ModuleRasterPS
             Dim a(3), b(3) As Integer
             Dim i As Integer
 
-            Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
-            Dim x, y, xx, yy As Integer
+            Dim x, y As Integer
             Dim w As Integer = img.Width
             Dim h As Integer = img.Height
 
@@ -2222,7 +2177,7 @@ Module ModuleRasterPS
             Dim flt() As Integer = New Integer(3) {}
             Dim filsize, filelems As Integer
             Dim Hsquare3(2, 2), Hdiamond5(4, 4), Hround3(2, 2), Hcircle5(4, 4), Hdiskformed5(4, 4) As Double
-            Dim u1, u2, v1, v2, xs, ys As Integer
+            Dim xs, ys As Integer
 
             If img.PixelFormat.ToString().EndsWith("Indexed") Then
                 MsgBox("Not possible for this Image Format", MsgBoxStyle.Information, "Incompatible Format")
@@ -2474,7 +2429,6 @@ Module ModuleRasterPS
                 Dim col, interpolatedColor As Color
                 Dim intCtr, intVals() As Integer
                 Dim ctr_row, ctr_col, xi, yi As Integer
-                Dim acu1, acu2 As Double
                 Dim x, y As Double
                 Dim valI(), valII() As Double
                 Dim clr_x, clr_y As Integer
@@ -2562,7 +2516,6 @@ Module ModuleRasterPS
                 Dim col, interpolatedColor As Color
                 Dim intCtr, intVals() As Integer
                 Dim ctr_clmn, ctr_row, xi, yi As Integer
-                Dim acu1, acu2 As Double
                 Dim x, y As Double
                 Dim valI(), valII() As Double
                 Dim clr_x, clr_y As Integer
@@ -2644,7 +2597,7 @@ Module ModuleRasterPS
 
             Public Overridable Function applyTo(ByVal img As Bitmap, ByVal intPol As RPSgeoInterp.PixelInterpolator) As RPSimgResult
                 Dim x, y As Integer
-                Dim p, cn As Color
+                Dim cn As Color
                 Dim erg As New RPSimgResult
                 Dim imgmap As RPSgeoMapping.Mapping
 
@@ -2657,7 +2610,6 @@ Module ModuleRasterPS
                 ' pixels never disturbs the samples still to be read.
                 intPol.setImageProcessor(img)
 
-                Dim provalues() As System.Drawing.Imaging.PropertyItem = img.PropertyItems
                 Dim w As Integer = img.Width
                 Dim h As Integer = img.Height
                 Dim pnt As New Point2Ddbl(0, 0)
@@ -2668,7 +2620,6 @@ Module ModuleRasterPS
                 ' throw.
                 For y = 0 To h - 1
                     For x = 0 To w - 1
-                        p = img.GetPixel(x, y)
                         pnt.setLocation(x, y)
                         ' Some applyTo implementations move the given point and return it, while
                         ' AffineMapping returns a new one. Reassigning pnt here and calling
@@ -2840,9 +2791,7 @@ Module ModuleRasterPS
             Public Overrides Function getInverse() As Mapping
                 ' A mapping that already takes output to source coordinates is used as it is.
                 If isInverse Then Return Me
-                Dim me2 As LinearMapping = Me
-                Dim inv As LinearMapping = New LinearMapping
-                inv = DirectCast(me2.duplicate(), LinearMapping)
+                Dim inv As LinearMapping = DirectCast(duplicate(), LinearMapping)
                 ' Determinant of the 3x3 matrix. A singular matrix gives d = 0, and the divisions
                 ' then produce infinities or NaN rather than an exception.
                 Dim d As Double = a11 * a22 * a33 + a12 * a23 * a31 + a13 * a21 * a32 _
@@ -2872,8 +2821,7 @@ Module ModuleRasterPS
             ''' and then B. The copy keeps this instance's isInverse.
             ''' </summary>
             Public Function concat(ByVal B As LinearMapping) As LinearMapping
-                Dim me2 As LinearMapping = Me
-                Dim reslt As LinearMapping = DirectCast(me2.duplicate(), LinearMapping)
+                Dim reslt As LinearMapping = DirectCast(duplicate(), LinearMapping)
 
                 reslt.a11 = B.a11 * a11 + B.a12 * a21 + B.a13 * a31
                 reslt.a12 = B.a11 * a12 + B.a12 * a22 + B.a13 * a32
