@@ -10,9 +10,9 @@ Public Class FormRasterPS
     Private Sub FormRasterPS_Load(ByVal sender As System.Object, _
                                   ByVal e As System.EventArgs) Handles MyBase.Load
 
-        ' A value of 1 selects German dialog texts in Open and Save; any other value gives
+        ' enumLang.Deutsch selects German dialog texts in Open and Save; any other value gives
         ' English.
-        pubLanguage = 2
+        pubLanguage = enumLang.English
 
         HScrollBar1.Dock = DockStyle.Bottom
         VScrollBar1.Dock = DockStyle.Right
@@ -79,7 +79,7 @@ Public Class FormRasterPS
 
         OpenFileDialog1.InitialDirectory = Application.StartupPath
 
-        If pubLanguage = 1 Then
+        If pubLanguage = enumLang.Deutsch Then
 
             OpenFileDialog1.Filter = "Bilder (*.bmp;*.gif;*.jpg;*.png;*.tif;*.wmf)|" & _
                                      "*.bmp;*.gif;*.jpg;*.png;*.tif;*.wmf;|" & _
@@ -164,7 +164,7 @@ Public Class FormRasterPS
 
         SaveFileDialog1.InitialDirectory = Application.StartupPath
 
-        If pubLanguage = 1 Then
+        If pubLanguage = enumLang.Deutsch Then
 
             SaveFileDialog1.Filter = "Windows Bitmap (*.bmp)|*.bmp|" & _
                                      " GIF (*.gif)|*.gif|" & _
@@ -255,26 +255,26 @@ Public Class FormRasterPS
         height = PictureBoxResult.Height
 
         If colorSpace = 0 Then
-            ans = objHisto.binnedHistogram(bmp_input, 5)
+            ans = objHisto.binnedHistogram(bmp_input, enumChannel.RGB)
             ' A False ans skips all three plots, but plotImageInfo below still runs.
-            If ans = True Then objHisto.plotHistogram(objgr_result, 1, 1, height)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 2, 2, height)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 3, 3, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.Red, 1, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.Green, 2, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.Blue, 3, height)
         ElseIf colorSpace = 1 Then
-            ans = objHisto.binnedHistogram(bmp_input, 15)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 11, 1, height)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 12, 2, height)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 13, 3, height)
+            ans = objHisto.binnedHistogram(bmp_input, enumChannel.CMY)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.Cyan, 1, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.Magenta, 2, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.Yellow, 3, height)
         ElseIf colorSpace = 2 Then
-            ans = objHisto.binnedHistogram(bmp_input, 25)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 21, 1, height)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 22, 2, height)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 23, 3, height)
+            ans = objHisto.binnedHistogram(bmp_input, enumChannel.HSV)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.HSV_Hue, 1, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.HSV_Saturation, 2, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.HSV_Value, 3, height)
         ElseIf colorSpace = 3 Then
-            ans = objHisto.binnedHistogram(bmp_input, 35)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 31, 1, height)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 32, 2, height)
-            If ans = True Then objHisto.plotHistogram(objgr_result, 33, 3, height)
+            ans = objHisto.binnedHistogram(bmp_input, enumChannel.HLS)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.HLS_Hue, 1, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.HLS_Luminance, 2, height)
+            If ans = True Then objHisto.plotHistogram(objgr_result, enumChannel.HLS_Saturation, 3, height)
         End If
 
         objHisto.plotImageInfo(objgr_result, bmp_input)
@@ -304,25 +304,25 @@ Public Class FormRasterPS
 
         ' Same layout as the histogram handler, with plotStatistics in place of plotHistogram.
         If colorSpace = 0 Then
-            ans = objHisto.binnedHistogram(bmp_input, 5)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 1, 1, height)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 2, 2, height)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 3, 3, height)
+            ans = objHisto.binnedHistogram(bmp_input, enumChannel.RGB)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.Red, 1, height)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.Green, 2, height)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.Blue, 3, height)
         ElseIf colorSpace = 1 Then
-            ans = objHisto.binnedHistogram(bmp_input, 15)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 11, 1, height)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 12, 2, height)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 13, 3, height)
+            ans = objHisto.binnedHistogram(bmp_input, enumChannel.CMY)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.Cyan, 1, height)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.Magenta, 2, height)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.Yellow, 3, height)
         ElseIf colorSpace = 2 Then
-            ans = objHisto.binnedHistogram(bmp_input, 25)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 21, 1, height)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 22, 2, height)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 23, 3, height)
+            ans = objHisto.binnedHistogram(bmp_input, enumChannel.HSV)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.HSV_Hue, 1, height)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.HSV_Saturation, 2, height)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.HSV_Value, 3, height)
         ElseIf colorSpace = 3 Then
-            ans = objHisto.binnedHistogram(bmp_input, 35)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 31, 1, height)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 32, 2, height)
-            If ans = True Then objHisto.plotStatistics(objgr_result, 33, 3, height)
+            ans = objHisto.binnedHistogram(bmp_input, enumChannel.HLS)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.HLS_Hue, 1, height)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.HLS_Luminance, 2, height)
+            If ans = True Then objHisto.plotStatistics(objgr_result, enumChannel.HLS_Saturation, 3, height)
         End If
 
         objHisto.plotImageInfo(objgr_result, bmp_input)
@@ -373,7 +373,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Grayscale Image")
 
@@ -406,7 +406,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Binary Image")
 
@@ -430,13 +430,13 @@ Public Class FormRasterPS
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
-        ' All three calculation types restore pubimg the same way. pubCalcType 1 is set by point
-        ' operations and conversions, 2 by filters and 3 by geometric mappings.
-        If pubCalcType = 1 Then
+        ' All three calculation types restore pubimg the same way. pubCalcType pointOps is set by
+        ' point operations and conversions, filtering by filters and geoTrafos by geometric mappings.
+        If pubCalcType = enumCalcType.pointOps Then
             PictureBoxImage.Image = pubimg
-        ElseIf pubCalcType = 2 Then
+        ElseIf pubCalcType = enumCalcType.filtering Then
             PictureBoxImage.Image = pubimg
-        ElseIf pubCalcType = 3 Then
+        ElseIf pubCalcType = enumCalcType.geoTrafos Then
             PictureBoxImage.Image = pubimg
         End If
 
@@ -456,7 +456,7 @@ Public Class FormRasterPS
         bmp_input = PictureBoxImage.Image
         pubimg = bmp_input.Clone
 
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Invert Image")
 
@@ -504,7 +504,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Change Brightness")
 
@@ -538,7 +538,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Auto Contrast")
 
@@ -571,7 +571,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Histogram Equalization")
 
@@ -618,7 +618,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Gamma Correction")
 
@@ -665,7 +665,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Image Quantization")
 
@@ -711,7 +711,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 1
+        pubCalcType = enumCalcType.pointOps
 
         displayState(0, "Image Desaturation")
 
@@ -744,7 +744,7 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Box Filter")
 
@@ -777,16 +777,14 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Weighted Box Filter")
 
         Application.DoEvents()
 
-        ' weightedFilter serves several menu items, and the second argument picks which one. It is
-        ' 30 here, 31 for Gauss, 32 for edge sharpening, 51 for unsharp masking and 52 for
-        ' Laplace.
-        imgResult = filtering.weightedFilter(bmp_input, 30)
+        ' weightedFilter serves several menu items, and the second argument picks which one.
+        imgResult = filtering.weightedFilter(bmp_input, enumWeightFilter.RoundFilter)
 
         If imgResult.ans = True Then
             displayState(1, "Weighted Box Filter")
@@ -813,13 +811,13 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Gauss Filter")
 
         Application.DoEvents()
 
-        imgResult = filtering.weightedFilter(bmp_input, 31)
+        imgResult = filtering.weightedFilter(bmp_input, enumWeightFilter.GaussFilter_3x3)
 
         If imgResult.ans = True Then
             displayState(1, "Gauss Filter")
@@ -862,13 +860,13 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Edge Sharpening")
 
         Application.DoEvents()
 
-        imgResult = filtering.weightedFilter(bmp_input, 32)
+        imgResult = filtering.weightedFilter(bmp_input, enumWeightFilter.LaplaceFilter_3x3)
 
         ' Overwrites the first result, so the state label reflects only this step's ans.
         imgResult = filtering.edgeSharpening(bmp_filtered, imgResult.img, shapenVal)
@@ -912,13 +910,13 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Unsharp Masking")
 
         Application.DoEvents()
 
-        imgResult = filtering.weightedFilter(bmp_input, 51)
+        imgResult = filtering.weightedFilter(bmp_input, enumWeightFilter.GaussFilter_5x5)
 
         ' As in edge sharpening, the clone of the input and the filtered image go in together, and
         ' only this call's ans is shown.
@@ -949,14 +947,14 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Minimum Filter")
 
         Application.DoEvents()
 
         ' minmaxMedianFilter takes -1 for minimum, 1 for maximum and 0 for median.
-        imgResult = filtering.minmaxMedianFilter(bmp_input, -1)
+        imgResult = filtering.minmaxMedianFilter(bmp_input, enumNonLinFilter.Minimum)
 
         If imgResult.ans = True Then
             displayState(1, "Minimum Filter")
@@ -983,13 +981,13 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Maximum Filter")
 
         Application.DoEvents()
 
-        imgResult = filtering.minmaxMedianFilter(bmp_input, 1)
+        imgResult = filtering.minmaxMedianFilter(bmp_input, enumNonLinFilter.Maximum)
 
         If imgResult.ans = True Then
             displayState(1, "Maximum Filter")
@@ -1016,13 +1014,13 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Median Filter")
 
         Application.DoEvents()
 
-        imgResult = filtering.minmaxMedianFilter(bmp_input, 0)
+        imgResult = filtering.minmaxMedianFilter(bmp_input, enumNonLinFilter.Median)
 
         If imgResult.ans = True Then
             displayState(1, "Median Filter")
@@ -1049,13 +1047,13 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Laplace Filter")
 
         Application.DoEvents()
 
-        imgResult = filtering.weightedFilter(bmp_input, 52)
+        imgResult = filtering.weightedFilter(bmp_input, enumWeightFilter.LaplaceFilter_5x5)
 
         If imgResult.ans = True Then
             displayState(1, "Laplace Filter")
@@ -1082,14 +1080,14 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Sobel Operator")
 
         Application.DoEvents()
 
-        ' Sobel and Prewitt differ only in the second argument, 31 versus 32.
-        imgResult = filtering.gradientFilter(bmp_input, 31, 0)
+        ' Sobel and Prewitt differ only in the second argument.
+        imgResult = filtering.gradientFilter(bmp_input, enumGradFilter.SobelFilter_3x3, enumGradOutput.EdgeStrength)
 
         If imgResult.ans = True Then
             displayState(1, "Sobel Operator")
@@ -1116,13 +1114,13 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Prewitt Operator")
 
         Application.DoEvents()
 
-        imgResult = filtering.gradientFilter(bmp_input, 32, 0)
+        imgResult = filtering.gradientFilter(bmp_input, enumGradFilter.PrewittFilter_3x3, enumGradOutput.EdgeStrength)
 
         If imgResult.ans = True Then
             displayState(1, "Prewitt Operator")
@@ -1149,15 +1147,14 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Morphological Erosion")
 
         Application.DoEvents()
 
-        ' 30 is the same code Opening and Closing use for the 8-neighbourhood 3×3 element. Erosion
-        ' passes -1 and Dilatation 1.
-        imgResult = filtering.morphologFilter(bmp_input, -1, 30)
+        ' The same 8-neighbourhood 3×3 element that Opening and Closing offer as choice 2.
+        imgResult = filtering.morphologFilter(bmp_input, enumMorphOper.Erosion, enumMorphFilter.Neighbourhood8_3x3)
 
         If imgResult.ans = True Then
             displayState(1, "Morphological Erosion")
@@ -1184,13 +1181,13 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Morphological Dilatation")
 
         Application.DoEvents()
 
-        imgResult = filtering.morphologFilter(bmp_input, 1, 30)
+        imgResult = filtering.morphologFilter(bmp_input, enumMorphOper.Dilatation, enumMorphFilter.Neighbourhood8_3x3)
 
         If imgResult.ans = True Then
             displayState(1, "Morphological Dilatation")
@@ -1228,14 +1225,13 @@ Public Class FormRasterPS
             filtElement = CInt(Val(message))
         Loop
 
-        ' Turns the menu choice into the element code passed to morphologFilter: 1 → 20, 2 → 30, 3
-        ' → 50.
+        ' Turns the menu choice into the element code passed to morphologFilter.
         If filtElement = 1 Then
-            filtElement = 20
+            filtElement = enumMorphFilter.Neighbourhood4_3x3
         ElseIf filtElement = 2 Then
-            filtElement = 30
+            filtElement = enumMorphFilter.Neighbourhood8_3x3
         ElseIf filtElement = 3 Then
-            filtElement = 50
+            filtElement = enumMorphFilter.DiskFormedFilter_5x5
         End If
 
         '----- Original sichern
@@ -1243,17 +1239,17 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Morphological Opening")
 
         Application.DoEvents()
 
-        ' Opening passes -1 (the erosion code) before 1 (the dilation code), and Closing uses the
+        ' Opening passes Erosion before Dilatation, and Closing uses the
         ' reverse order. Only the second call's ans reaches the state label.
-        imgResult = filtering.morphologFilter(bmp_input, -1, filtElement)
+        imgResult = filtering.morphologFilter(bmp_input, enumMorphOper.Erosion, filtElement)
 
-        imgResult = filtering.morphologFilter(bmp_input, 1, filtElement)
+        imgResult = filtering.morphologFilter(bmp_input, enumMorphOper.Dilatation, filtElement)
 
         If imgResult.ans = True Then
             displayState(1, "Morphological Opening")
@@ -1292,11 +1288,11 @@ Public Class FormRasterPS
         Loop
 
         If filtElement = 1 Then
-            filtElement = 20
+            filtElement = enumMorphFilter.Neighbourhood4_3x3
         ElseIf filtElement = 2 Then
-            filtElement = 30
+            filtElement = enumMorphFilter.Neighbourhood8_3x3
         ElseIf filtElement = 3 Then
-            filtElement = 50
+            filtElement = enumMorphFilter.DiskFormedFilter_5x5
         End If
 
         '----- Original sichern
@@ -1304,15 +1300,15 @@ Public Class FormRasterPS
         pubimg = bmp_input.Clone
 
         '-----
-        pubCalcType = 2
+        pubCalcType = enumCalcType.filtering
 
         displayState(0, "Morphological Closing")
 
         Application.DoEvents()
 
-        imgResult = filtering.morphologFilter(bmp_input, 1, filtElement)
+        imgResult = filtering.morphologFilter(bmp_input, enumMorphOper.Dilatation, filtElement)
 
-        imgResult = filtering.morphologFilter(bmp_input, -1, filtElement)
+        imgResult = filtering.morphologFilter(bmp_input, enumMorphOper.Erosion, filtElement)
 
         If imgResult.ans = True Then
             displayState(1, "Morphological Closing")
@@ -1380,7 +1376,7 @@ Public Class FormRasterPS
         ' Taken after the dialog, so discarding it keeps the previous undo image.
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         displayState(0, "Geometric Translation")
 
@@ -1450,7 +1446,7 @@ Public Class FormRasterPS
         ' use the same order.
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         displayState(0, "Geometric Scaling")
 
@@ -1511,7 +1507,7 @@ Public Class FormRasterPS
         bmp_input = PictureBoxImage.Image
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         displayState(0, "Geometric Rotation")
 
@@ -1579,7 +1575,7 @@ Public Class FormRasterPS
         bmp_input = PictureBoxImage.Image
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         displayState(0, "Geometric Shear")
 
@@ -1621,7 +1617,7 @@ Public Class FormRasterPS
             ' pubActiveFunc tells MouseUp which handler to call back and how many clicks to wait
             ' for. pubpick_count restarts at 0 so the source/target alternation starts with a
             ' source point, and both lists are emptied so the round reads only its own clicks.
-            pubActiveFunc = 1
+            pubActiveFunc = enumActiveFunc.AffineAll
             pubpick_count = 0
             pubpick_points1.Clear()
             pubpick_points2.Clear()
@@ -1644,7 +1640,7 @@ Public Class FormRasterPS
         bmp_input = PictureBoxImage.Image
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         '----- Transformation
         displayState(0, "Geometric Affine-All")
@@ -1680,12 +1676,12 @@ Public Class FormRasterPS
 
         If PictureBoxImage.Tag = "" Then Exit Sub
 
-        ' Same two-phase flow as Affine All, with four pairs (eight clicks) and pubActiveFunc = 2.
+        ' Same two-phase flow as Affine All, with four pairs (eight clicks) and pubActiveFunc = Projective.
         If Not pubpick_done Then
             MsgBox("Please pick 4 identical Points: each first from then to Location!", _
                     MsgBoxStyle.Information, "Identical Points")
 
-            pubActiveFunc = 2
+            pubActiveFunc = enumActiveFunc.Projective
             pubpick_count = 0
             pubpick_points1.Clear()
             pubpick_points2.Clear()
@@ -1708,7 +1704,7 @@ Public Class FormRasterPS
         bmp_input = PictureBoxImage.Image
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         '----- Transformation
         displayState(0, "Projective Mapping")
@@ -1746,7 +1742,7 @@ Public Class FormRasterPS
             MsgBox("Please pick 4 identical Points: each first from then to Location!", _
                     MsgBoxStyle.Information, "Identical Points")
 
-            pubActiveFunc = 3
+            pubActiveFunc = enumActiveFunc.Bilinear
             pubpick_count = 0
             pubpick_points1.Clear()
             pubpick_points2.Clear()
@@ -1769,7 +1765,7 @@ Public Class FormRasterPS
         bmp_input = PictureBoxImage.Image
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         '----- Transformation
         displayState(0, "Bilinear Mapping")
@@ -1855,7 +1851,7 @@ Public Class FormRasterPS
         '----- Original sichern
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         displayState(0, "Twirl Mapping")
 
@@ -1936,7 +1932,7 @@ Public Class FormRasterPS
         '----- Original sichern
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         displayState(0, "Ripple Mapping")
 
@@ -2019,7 +2015,7 @@ Public Class FormRasterPS
         '----- Original sichern
         pubimg = bmp_input.Clone
 
-        pubCalcType = 3
+        pubCalcType = enumCalcType.geoTrafos
 
         displayState(0, "Sphere Mapping")
 
@@ -2180,7 +2176,7 @@ Public Class FormRasterPS
         ' again together with the first target point.
         Call Me.plotPickPoints(pubpick_points1.Count - 1)
 
-        If pubActiveFunc = 1 Then
+        If pubActiveFunc = enumActiveFunc.AffineAll Then
 
             ' Three point pairs need six clicks. The handler is then re-entered with pubpick_done
             ' set, so it runs past the picking prompt.
@@ -2191,7 +2187,7 @@ Public Class FormRasterPS
 
             End If
 
-        ElseIf pubActiveFunc = 2 Then
+        ElseIf pubActiveFunc = enumActiveFunc.Projective Then
 
             ' Projective and bilinear mappings both wait for four pairs, that is eight clicks.
             If pubpick_count = 2 * 4 Then
@@ -2201,7 +2197,7 @@ Public Class FormRasterPS
 
             End If
 
-        ElseIf pubActiveFunc = 3 Then
+        ElseIf pubActiveFunc = enumActiveFunc.Bilinear Then
 
             If pubpick_count = 2 * 4 Then
 

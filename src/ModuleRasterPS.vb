@@ -230,31 +230,31 @@ Module ModuleRasterPS
             For y = 0 To h - 1
                 For x = 0 To w - 1
                     p = img.GetPixel(x, y)
-                    If channel = 0 Then
+                    If channel = enumChannel.Gray Then
                         ' The gray value is the plain mean and may be fractional, e.g. (10 + 11 +
                         ' 11) / 3 = 10.67.
                         ta(0) = (Int(p.R) + Int(p.G) + Int(p.B)) / 3
-                    ElseIf channel = 1 Then
+                    ElseIf channel = enumChannel.Red Then
                         ta(1) = Int(p.R)
-                    ElseIf channel = 2 Then
+                    ElseIf channel = enumChannel.Green Then
                         ta(2) = Int(p.G)
-                    ElseIf channel = 3 Then
+                    ElseIf channel = enumChannel.Blue Then
                         ta(3) = Int(p.B)
-                    ElseIf channel = 4 Then
+                    ElseIf channel = enumChannel.Alpha Then
                         ta(4) = Int(p.A)
-                    ElseIf channel = 5 Then
+                    ElseIf channel = enumChannel.RGB Then
                         ta(1) = Int(p.R) : ta(2) = Int(p.G) : ta(3) = Int(p.B)
-                    ElseIf channel = 15 Then
+                    ElseIf channel = enumChannel.CMY Then
                         ' RGBtoCMY returns values in 0..255, so CMY stays in the branch that bins
                         ' values directly.
                         iw(0) = Int(p.R) : iw(1) = Int(p.G) : iw(2) = Int(p.B)
                         iwconv = obj_color.RGBtoCMY(iw)
                         ta(1) = iwconv(0) : ta(2) = iwconv(1) : ta(3) = iwconv(2)
-                    ElseIf channel = 25 Then
+                    ElseIf channel = enumChannel.HSV Then
                         iw(0) = Int(p.R) : iw(1) = Int(p.G) : iw(2) = Int(p.B)
                         iwconv = obj_color.RGBtoHSV(iw)
                         ta(1) = iwconv(0) : ta(2) = iwconv(1) : ta(3) = iwconv(2)
-                    ElseIf channel = 35 Then
+                    ElseIf channel = enumChannel.HLS Then
                         iw(0) = Int(p.R) : iw(1) = Int(p.G) : iw(2) = Int(p.B)
                         iwconv = obj_color.RGBtoHLS(iw)
                         ta(1) = iwconv(0) : ta(2) = iwconv(1) : ta(3) = iwconv(2)
@@ -263,8 +263,8 @@ Module ModuleRasterPS
                     ' All five slots are processed for every pixel. Slots the chosen channel does
                     ' not fill keep ta = 0, so they count every pixel into bin 0.
                     For ntel = 0 To 4
-                        If channel <= 15 Then
-                            ' Channels up to 15 carry values 0..255: gray, RGB, alpha and CMY.
+                        If channel <= enumChannel.CMY Then
+                            ' Channels up to CMY carry values 0..255: gray, RGB, alpha and CMY.
                             ' Assigning the Double to the Integer hmap rounds to the nearest
                             ' integer, so a gray mean of 10.67 lands in bin 11.
                             hmap = ta(ntel) * B / K
@@ -316,7 +316,7 @@ Module ModuleRasterPS
                 Sc(ntel) = 0
                 En(ntel) = 0
                 For i = 0 To amax
-                    If channel <= 15 Then
+                    If channel <= enumChannel.CMY Then
                         tb = i
                     Else
                         tb = i / BN
@@ -353,51 +353,51 @@ Module ModuleRasterPS
             ' Out-of-range positions fall back to the top band.
             If pos < 1 Or pos > 3 Then pos = 1
 
-            If channel = 0 Or channel = 4 Then
+            If channel = enumChannel.Gray Or channel = enumChannel.Alpha Then
                 stit = "Histogram"
-            ElseIf channel >= 1 And channel <= 3 _
-                Or channel = 5 Then
+            ElseIf channel >= enumChannel.Red And channel <= enumChannel.Blue _
+                Or channel = enumChannel.RGB Then
                 stit = "Histogram (RGB)"
-            ElseIf channel >= 11 And channel <= 13 _
-                Or channel = 15 Then
+            ElseIf channel >= enumChannel.Cyan And channel <= enumChannel.Yellow _
+                Or channel = enumChannel.CMY Then
                 stit = "Histogram (CMY)"
-            ElseIf channel >= 21 And channel <= 23 _
-                Or channel = 25 Then
+            ElseIf channel >= enumChannel.HSV_Hue And channel <= enumChannel.HSV_Value _
+                Or channel = enumChannel.HSV Then
                 stit = "Histogram (HSV)"
-            ElseIf channel >= 31 And channel <= 33 _
-                Or channel = 35 Then
+            ElseIf channel >= enumChannel.HLS_Hue And channel <= enumChannel.HLS_Saturation _
+                Or channel = enumChannel.HLS Then
                 stit = "Histogram (HLS)"
             Else
                 stit = "Histogram"
             End If
 
-            If channel = 0 Then
+            If channel = enumChannel.Gray Then
                 sbrush = New SolidBrush(Color.Black) : ntel = channel
-            ElseIf channel = 1 Then
+            ElseIf channel = enumChannel.Red Then
                 sbrush = New SolidBrush(Color.Red) : ntel = 1
-            ElseIf channel = 2 Then
+            ElseIf channel = enumChannel.Green Then
                 sbrush = New SolidBrush(Color.Green) : ntel = 2
-            ElseIf channel = 3 Then
+            ElseIf channel = enumChannel.Blue Then
                 sbrush = New SolidBrush(Color.Blue) : ntel = 3
-            ElseIf channel = 4 Then
+            ElseIf channel = enumChannel.Alpha Then
                 sbrush = New SolidBrush(Color.Black) : ntel = 4
-            ElseIf channel = 11 Then
+            ElseIf channel = enumChannel.Cyan Then
                 sbrush = New SolidBrush(Color.Cyan) : ntel = 1
-            ElseIf channel = 12 Then
+            ElseIf channel = enumChannel.Magenta Then
                 sbrush = New SolidBrush(Color.Magenta) : ntel = 2
-            ElseIf channel = 13 Then
+            ElseIf channel = enumChannel.Yellow Then
                 sbrush = New SolidBrush(Color.Yellow) : ntel = 3
-            ElseIf channel = 21 Then
+            ElseIf channel = enumChannel.HSV_Hue Then
                 sbrush = New SolidBrush(Color.Purple) : ntel = 1
-            ElseIf channel = 22 Then
+            ElseIf channel = enumChannel.HSV_Saturation Then
                 sbrush = New SolidBrush(Color.Olive) : ntel = 2
-            ElseIf channel = 23 Then
+            ElseIf channel = enumChannel.HSV_Value Then
                 sbrush = New SolidBrush(Color.Orange) : ntel = 3
-            ElseIf channel = 31 Then
+            ElseIf channel = enumChannel.HLS_Hue Then
                 sbrush = New SolidBrush(Color.Orchid) : ntel = 1
-            ElseIf channel = 32 Then
+            ElseIf channel = enumChannel.HLS_Luminance Then
                 sbrush = New SolidBrush(Color.Khaki) : ntel = 2
-            ElseIf channel = 33 Then
+            ElseIf channel = enumChannel.HLS_Saturation Then
                 sbrush = New SolidBrush(Color.Teal) : ntel = 3
             End If
 
@@ -446,51 +446,51 @@ Module ModuleRasterPS
             Dim xtxt, ylint, oy As Integer
 
             If pos < 1 Or pos > 3 Then pos = 1
-            If channel = 0 Or channel = 4 Then
+            If channel = enumChannel.Gray Or channel = enumChannel.Alpha Then
                 stit = "Statistical Data"
-            ElseIf channel >= 1 And channel <= 3 _
-                Or channel = 5 Then
+            ElseIf channel >= enumChannel.Red And channel <= enumChannel.Blue _
+                Or channel = enumChannel.RGB Then
                 stit = "Statistical Data (RGB)"
-            ElseIf channel >= 11 And channel <= 13 _
-                Or channel = 15 Then
+            ElseIf channel >= enumChannel.Cyan And channel <= enumChannel.Yellow _
+                Or channel = enumChannel.CMY Then
                 stit = "Statistical Data (CMY)"
-            ElseIf channel >= 21 And channel <= 23 _
-                Or channel = 25 Then
+            ElseIf channel >= enumChannel.HSV_Hue And channel <= enumChannel.HSV_Value _
+                Or channel = enumChannel.HSV Then
                 stit = "Statistical Data (HSV)"
-            ElseIf channel >= 31 And channel <= 33 _
-                Or channel = 35 Then
+            ElseIf channel >= enumChannel.HLS_Hue And channel <= enumChannel.HLS_Saturation _
+                Or channel = enumChannel.HLS Then
                 stit = "Statistical Data (HLS)"
             Else
                 stit = "Histogram"
             End If
 
-            If channel = 0 Then
+            If channel = enumChannel.Gray Then
                 sbrush = New SolidBrush(Color.Black) : ntel = channel
-            ElseIf channel = 1 Then
+            ElseIf channel = enumChannel.Red Then
                 sbrush = New SolidBrush(Color.Red) : ntel = 1
-            ElseIf channel = 2 Then
+            ElseIf channel = enumChannel.Green Then
                 sbrush = New SolidBrush(Color.Green) : ntel = 2
-            ElseIf channel = 3 Then
+            ElseIf channel = enumChannel.Blue Then
                 sbrush = New SolidBrush(Color.Blue) : ntel = 3
-            ElseIf channel = 4 Then
+            ElseIf channel = enumChannel.Alpha Then
                 sbrush = New SolidBrush(Color.Black) : ntel = 4
-            ElseIf channel = 11 Then
+            ElseIf channel = enumChannel.Cyan Then
                 sbrush = New SolidBrush(Color.Cyan) : ntel = 1
-            ElseIf channel = 12 Then
+            ElseIf channel = enumChannel.Magenta Then
                 sbrush = New SolidBrush(Color.Magenta) : ntel = 2
-            ElseIf channel = 13 Then
+            ElseIf channel = enumChannel.Yellow Then
                 sbrush = New SolidBrush(Color.Yellow) : ntel = 3
-            ElseIf channel = 21 Then
+            ElseIf channel = enumChannel.HSV_Hue Then
                 sbrush = New SolidBrush(Color.Purple) : ntel = 1
-            ElseIf channel = 22 Then
+            ElseIf channel = enumChannel.HSV_Saturation Then
                 sbrush = New SolidBrush(Color.Olive) : ntel = 2
-            ElseIf channel = 23 Then
+            ElseIf channel = enumChannel.HSV_Value Then
                 sbrush = New SolidBrush(Color.Orange) : ntel = 3
-            ElseIf channel = 31 Then
+            ElseIf channel = enumChannel.HLS_Hue Then
                 sbrush = New SolidBrush(Color.Orchid) : ntel = 1
-            ElseIf channel = 32 Then
+            ElseIf channel = enumChannel.HLS_Luminance Then
                 sbrush = New SolidBrush(Color.Khaki) : ntel = 2
-            ElseIf channel = 33 Then
+            ElseIf channel = enumChannel.HLS_Saturation Then
                 sbrush = New SolidBrush(Color.Teal) : ntel = 3
             End If
 
@@ -1715,7 +1715,7 @@ Module ModuleRasterPS
             ifilter = img.Clone
 
             ' 2 Dimensional array
-            If filnum = 30 Then
+            If filnum = enumWeightFilter.RoundFilter Then
                 filsize = 2 : filscal = 1
 
                 Hround3(0, 0) = 0.075 : Hround3(0, 1) = 0.125 : Hround3(0, 2) = 0.075
@@ -1724,7 +1724,7 @@ Module ModuleRasterPS
 
                 hfil = New Double(filsize, filsize) {}
                 hfil = Hround3
-            ElseIf filnum = 31 Then
+            ElseIf filnum = enumWeightFilter.GaussFilter_3x3 Then
                 filsize = 2 : filscal = 6
 
                 Hgauss3(0, 0) = 0.0 : Hgauss3(0, 1) = 1.0 : Hgauss3(0, 2) = 0.0
@@ -1733,7 +1733,7 @@ Module ModuleRasterPS
 
                 hfil = New Double(filsize, filsize) {}
                 hfil = Hgauss3
-            ElseIf filnum = 32 Then
+            ElseIf filnum = enumWeightFilter.LaplaceFilter_3x3 Then
                 ' The Laplace kernels sum to 0, so filscal 0 skips the division; negative
                 ' responses are clamped to 0 below.
                 filsize = 2 : filscal = 0
@@ -1744,7 +1744,7 @@ Module ModuleRasterPS
 
                 hfil = New Double(filsize, filsize) {}
                 hfil = Hlaplace3
-            ElseIf filnum = 51 Then
+            ElseIf filnum = enumWeightFilter.GaussFilter_5x5 Then
                 filsize = 4 : filscal = 57
 
                 Hgauss5(0, 0) = 0 : Hgauss5(0, 1) = 1 : Hgauss5(0, 2) = 2 : Hgauss5(0, 3) = 1 : Hgauss5(0, 4) = 0
@@ -1755,7 +1755,7 @@ Module ModuleRasterPS
 
                 hfil = New Double(filsize, filsize) {}
                 hfil = Hgauss5
-            ElseIf filnum = 52 Then
+            ElseIf filnum = enumWeightFilter.LaplaceFilter_5x5 Then
                 filsize = 4 : filscal = 0
 
                 Hlaplace5(0, 0) = 0 : Hlaplace5(0, 1) = 0 : Hlaplace5(0, 2) = -1 : Hlaplace5(0, 3) = 0 : Hlaplace5(0, 4) = 0
@@ -1864,7 +1864,7 @@ Module ModuleRasterPS
                     col = ifilter.GetPixel(x, y)
 
                     ' Min and max start from the centre pixel, which belongs to the window anyway.
-                    If filnum = -1 Or filnum = 1 Then
+                    If filnum = enumNonLinFilter.Minimum Or filnum = enumNonLinFilter.Maximum Then
                         flt(1) = Int(col.R) : flt(2) = Int(col.G) : flt(3) = Int(col.B)
                     Else
                         listRed.Clear() : listGreen.Clear() : listBlue.Clear()
@@ -1874,11 +1874,11 @@ Module ModuleRasterPS
                         For xx = -1 To 1
                             col = ifilter.GetPixel(x + xx, y + yy)
 
-                            If filnum = -1 Then
+                            If filnum = enumNonLinFilter.Minimum Then
                                 If (Int(col.R) < flt(1)) Then flt(1) = Int(col.R)
                                 If (Int(col.G) < flt(2)) Then flt(2) = Int(col.G)
                                 If (Int(col.B) < flt(3)) Then flt(3) = Int(col.B)
-                            ElseIf filnum = 1 Then
+                            ElseIf filnum = enumNonLinFilter.Maximum Then
                                 If (Int(col.R) > flt(1)) Then flt(1) = Int(col.R)
                                 If (Int(col.G) > flt(2)) Then flt(2) = Int(col.G)
                                 If (Int(col.B) > flt(3)) Then flt(3) = Int(col.B)
@@ -1890,14 +1890,14 @@ Module ModuleRasterPS
                         Next xx
                     Next yy
 
-                    If filnum = -1 Or filnum = 1 Then
+                    If filnum = enumNonLinFilter.Minimum Or filnum = enumNonLinFilter.Maximum Then
                         For i = 1 To 3
                             a(i) = flt(i)
                         Next i
                     Else
                         listRed.Sort()
                         ' Index 4 of the nine sorted values is the median. Any filnum other than
-                        ' −1 and 1 selects it.
+                        ' Minimum and Maximum selects it.
                         a(1) = listRed(4)
                         listGreen.Sort()
                         a(2) = listGreen(4)
@@ -2065,7 +2065,7 @@ Module ModuleRasterPS
             ifilter = img.Clone
 
             ' 2 Dimensional array
-            If filnum = 31 Then
+            If filnum = enumGradFilter.SobelFilter_3x3 Then
                 filsize = 2 : filscal = 0
 
                 HSOBEL_horizonMask(0, 0) = -1.0 : HSOBEL_horizonMask(0, 1) = 0.0 : HSOBEL_horizonMask(0, 2) = 1.0
@@ -2074,7 +2074,7 @@ Module ModuleRasterPS
 
                 hfil = New Double(filsize, filsize) {}
                 hfil = HSOBEL_horizonMask
-            ElseIf filnum = 32 Then
+            ElseIf filnum = enumGradFilter.PrewittFilter_3x3 Then
                 filsize = 2 : filscal = 0
 
                 Hsobel_verticalMask(0, 0) = -1.0 : Hsobel_verticalMask(0, 1) = 0.0 : Hsobel_verticalMask(0, 2) = 1.0
@@ -2136,7 +2136,7 @@ Module ModuleRasterPS
                         If (angle(i) < 0) Then angle(i) = 0
                     Next i
 
-                    If strengthOrOrient = 1 Then
+                    If strengthOrOrient = enumGradOutput.EdgeOrientation Then
                         colnew = Color.FromArgb(angle(1), angle(2), angle(3))
                     Else
                         colnew = Color.FromArgb(a(1), a(2), a(3))
@@ -2190,7 +2190,7 @@ Module ModuleRasterPS
             ifilter = img.Clone
 
             ' 2 Dimensional array
-            If filnum = 20 Then
+            If filnum = enumMorphFilter.Neighbourhood4_3x3 Then
                 filsize = 2 : filelems = 5
 
                 Hsquare3(0, 0) = 0 : Hsquare3(0, 1) = 1 : Hsquare3(0, 2) = 0
@@ -2199,7 +2199,7 @@ Module ModuleRasterPS
 
                 hfil = New Double(filsize, filsize) {}
                 hfil = Hsquare3
-            ElseIf filnum = 30 Then
+            ElseIf filnum = enumMorphFilter.Neighbourhood8_3x3 Then
                 filsize = 2 : filelems = 9
 
                 Hround3(0, 0) = 1 : Hround3(0, 1) = 1 : Hround3(0, 2) = 1
@@ -2208,7 +2208,7 @@ Module ModuleRasterPS
 
                 hfil = New Double(filsize, filsize) {}
                 hfil = Hround3
-            ElseIf filnum = 50 Then
+            ElseIf filnum = enumMorphFilter.DiskFormedFilter_5x5 Then
                 filsize = 4 : filelems = 9
 
                 Hdiskformed5(0, 0) = 0 : Hdiskformed5(0, 1) = 1 : Hdiskformed5(0, 2) = 1 : Hdiskformed5(0, 3) = 1 : Hdiskformed5(0, 4) = 0
@@ -2237,7 +2237,7 @@ Module ModuleRasterPS
                     ' The minimum starts at 255 and the maximum at 0, so the first window cell
                     ' replaces them.
                     If type < 0 Then
-                        b(1) = 255 : b(2) = 255 : b(3) = 255
+                        b(1) = amax : b(2) = amax : b(3) = amax
                     Else
                         b(1) = 0 : b(2) = 0 : b(3) = 0
                     End If
