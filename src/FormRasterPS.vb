@@ -829,7 +829,7 @@ Public Class FormRasterPS
 
     End Sub
 
-    Private Sub LaplaceFilterToolStripMenuItem_Click(ByVal sender As System.Object, _
+    Private Sub EdgeSharpToolStripMenuItem_Click(ByVal sender As System.Object, _
                                                      ByVal e As System.EventArgs) _
                                                      Handles EdgeSharpToolStripMenuItem.Click
 
@@ -2123,7 +2123,7 @@ Public Class FormRasterPS
                                       ByVal e As System.Windows.Forms.PaintEventArgs) _
                                       Handles PictureBoxImage.Paint
 
-        Dim hs_width, vs_height As Integer
+        Dim hs_height, vs_width As Integer
 
         ' The PictureBox has already drawn Image at its origin before raising Paint. Clearing
         ' first removes that unshifted copy, so only the scrolled drawing remains.
@@ -2131,20 +2131,20 @@ Public Class FormRasterPS
 
         If PictureBoxImage.Tag <> "" Then
 
-            vs_height = 0
-            hs_width = 0
+            vs_width = 0
+            hs_height = 0
 
-            ' vs_height receives the vertical bar's width and hs_width the horizontal bar's
+            ' vs_width receives the vertical bar's width and hs_height the horizontal bar's
             ' height. These are the strips each docked bar covers inside the box.
-            If VScrollBar1.Visible Then vs_height = VScrollBar1.Width
-            If HScrollBar1.Visible Then hs_width = HScrollBar1.Height
+            If VScrollBar1.Visible Then vs_width = VScrollBar1.Width
+            If HScrollBar1.Visible Then hs_height = HScrollBar1.Height
 
             ' Source and destination rectangles are the same size, so pixels are drawn 1:1 with no
             ' scaling. The source starts at the scroll bar values, which shifts the image under
             ' the view.
             e.Graphics.DrawImage(PictureBoxImage.Image, _
-                                 New Rectangle(0, 0, PictureBoxImage.Right - vs_height, PictureBoxImage.Bottom - hs_width), _
-                                 New Rectangle(HScrollBar1.Value, VScrollBar1.Value, PictureBoxImage.Right - vs_height, PictureBoxImage.Bottom - hs_width), _
+                                 New Rectangle(0, 0, PictureBoxImage.Right - vs_width, PictureBoxImage.Bottom - hs_height), _
+                                 New Rectangle(HScrollBar1.Value, VScrollBar1.Value, PictureBoxImage.Right - vs_width, PictureBoxImage.Bottom - hs_height), _
                                  GraphicsUnit.Pixel)
 
         End If

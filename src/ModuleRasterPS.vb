@@ -586,7 +586,7 @@ Module ModuleRasterPS
             Dim red, green, blue As Double
             ' ---------------------------------------
             Dim vmax, vmin, delta As Integer
-            Dim pwr As Double
+            Dim h As Double
             Dim amax As Double = 255
             Dim hue, sat, val As Double
 
@@ -598,7 +598,7 @@ Module ModuleRasterPS
             vmin = Math.Min(r, Math.Min(g, b))
             delta = vmax - vmin
 
-            pwr = vmax / amax
+            val = vmax / amax
 
             If (vmax > 0) Then
                 ' Example (200, 100, 50): vmax 200, vmin 50, delta 150, saturation 0.75.
@@ -613,24 +613,24 @@ Module ModuleRasterPS
                 green = (vmax - g) / delta
                 blue = (vmax - b) / delta
 
-                ' Red wins ties, then green. For (200, 100, 50): green = 0.667, blue = 1, hue =
+                ' Red wins ties, then green. For (200, 100, 50): green = 0.667, blue = 1, h =
                 ' 0.333 sectors, which is 0.0556 after dividing by 6.
                 If (r = vmax) Then
-                    hue = blue - green
+                    h = blue - green
                 ElseIf (g = vmax) Then
-                    hue = red - blue + 2.0
+                    h = red - blue + 2.0
                 ElseIf (b = vmax) Then
-                    hue = green - red + 4.0
+                    h = green - red + 4.0
                 End If
 
                 ' Sector values run from −1 to 5; adding 6 brings negative ones into 0..6.
-                If (hue < 0) Then hue = hue + 6
-                val = hue / 6.0
+                If (h < 0) Then h = h + 6
+                hue = h / 6.0
             Else
-                val = 0
+                hue = 0
             End If
 
-            cv(0) = val : cv(1) = sat : cv(2) = pwr
+            cv(0) = hue : cv(1) = sat : cv(2) = val
 
             Return cv
         End Function
@@ -698,7 +698,7 @@ Module ModuleRasterPS
             Dim cv(2) As Double
             Dim red, green, blue As Double
             ' ---------------------------------------
-            Dim vmax, vmin, delta, sm As Double
+            Dim rdist, gdist, bdist, sm As Double
             Dim hue As Double
 
 
@@ -730,19 +730,17 @@ Module ModuleRasterPS
 
             'hue
             If (maxVal > 0.0 And colorDifference > 0.0) Then
-                ' vmax, vmin and delta are reused here as each channel's distance from the
-                ' maximum, scaled by the spread.
-                vmax = (maxVal - red) / colorDifference
-                vmin = (maxVal - green) / colorDifference
-                delta = (maxVal - blue) / colorDifference
+                rdist = (maxVal - red) / colorDifference
+                gdist = (maxVal - green) / colorDifference
+                bdist = (maxVal - blue) / colorDifference
 
                 ' Red wins ties, then green.
                 If (red = maxVal) Then  'between yellow & magenta
-                    HLS_hue = delta - vmin
+                    HLS_hue = bdist - gdist
                 ElseIf (green = maxVal) Then   ' between cyan & yellow
-                    HLS_hue = vmax - delta + 2.0
+                    HLS_hue = rdist - bdist + 2.0
                 ElseIf (blue = maxVal) Then   ' between magenta & cyan
-                    HLS_hue = vmin - vmax + 4.0
+                    HLS_hue = gdist - rdist + 4.0
                 End If
 
                 If (HLS_hue < 0.0) Then HLS_hue = HLS_hue + 6.0
@@ -2051,7 +2049,7 @@ Module ModuleRasterPS
             Dim hfil(,) As Double
             Dim acc(6) As Integer
             Dim filsize, filscal As Integer
-            Dim HSOBEL_horizonMask(2, 2), Hsobel_verticalMask(2, 2), Hprewitt(2, 2) As Double
+            Dim HSOBEL_horizonMask(2, 2), Hprewitt(2, 2) As Double
             Dim xs, ys As Integer
 
             If img.PixelFormat.ToString().EndsWith("Indexed") Then
@@ -2077,21 +2075,21 @@ Module ModuleRasterPS
             ElseIf filnum = enumGradFilter.PrewittFilter_3x3 Then
                 filsize = 2 : filscal = 0
 
-                Hsobel_verticalMask(0, 0) = -1.0 : Hsobel_verticalMask(0, 1) = 0.0 : Hsobel_verticalMask(0, 2) = 1.0
-                Hsobel_verticalMask(1, 0) = -1.0 : Hsobel_verticalMask(1, 1) = 0.0 : Hsobel_verticalMask(1, 2) = 1.0
-                Hsobel_verticalMask(2, 0) = -1.0 : Hsobel_verticalMask(2, 1) = 0.0 : Hsobel_verticalMask(2, 2) = 1.0
-
-                hfil = New Double(filsize, filsize) {}
-                hfil = Hsobel_verticalMask
-            Else
-                filsize = 2 : filscal = 0
-
                 Hprewitt(0, 0) = -1.0 : Hprewitt(0, 1) = 0.0 : Hprewitt(0, 2) = 1.0
-                Hprewitt(1, 0) = -2.0 : Hprewitt(1, 1) = 0.0 : Hprewitt(1, 2) = 2.0
+                Hprewitt(1, 0) = -1.0 : Hprewitt(1, 1) = 0.0 : Hprewitt(1, 2) = 1.0
                 Hprewitt(2, 0) = -1.0 : Hprewitt(2, 1) = 0.0 : Hprewitt(2, 2) = 1.0
 
                 hfil = New Double(filsize, filsize) {}
                 hfil = Hprewitt
+            Else
+                filsize = 2 : filscal = 0
+
+                HSOBEL_horizonMask(0, 0) = -1.0 : HSOBEL_horizonMask(0, 1) = 0.0 : HSOBEL_horizonMask(0, 2) = 1.0
+                HSOBEL_horizonMask(1, 0) = -2.0 : HSOBEL_horizonMask(1, 1) = 0.0 : HSOBEL_horizonMask(1, 2) = 2.0
+                HSOBEL_horizonMask(2, 0) = -1.0 : HSOBEL_horizonMask(2, 1) = 0.0 : HSOBEL_horizonMask(2, 2) = 1.0
+
+                hfil = New Double(filsize, filsize) {}
+                hfil = HSOBEL_horizonMask
             End If
 
             ' ### original ############################
@@ -2444,27 +2442,25 @@ Module ModuleRasterPS
                 valII = New Double(2) {}
 
                 intVals = New Integer(2) {}
-                For ctr_col = 0 To 3 Step 1
-                    ' clr_x holds the row (y) index and clr_y the column (x) index, hence
-                    ' GetPixel(clr_y, clr_x).
-                    clr_x = yi - 1 + ctr_col
+                For ctr_row = 0 To 3 Step 1
+                    clr_y = yi - 1 + ctr_row
                     valII(0) = 0 : valII(1) = 0 : valII(2) = 0
-                    For ctr_row = 0 To 3 Step 1
-                        clr_y = xi - 1 + ctr_row
+                    For ctr_col = 0 To 3 Step 1
+                        clr_x = xi - 1 + ctr_col
 
                         col = Color.Black
-                        If clr_y >= 0 And clr_x >= 0 And clr_y < img.Width And clr_x < img.Height Then col = img.GetPixel(clr_y, clr_x)
-                        valII(0) = valII(0) + (col.R) * cubic(x - clr_y)
-                        valII(1) = valII(1) + (col.G) * cubic(x - clr_y)
-                        valII(2) = valII(2) + (col.B) * cubic(x - clr_y)
+                        If clr_x >= 0 And clr_y >= 0 And clr_x < img.Width And clr_y < img.Height Then col = img.GetPixel(clr_x, clr_y)
+                        valII(0) = valII(0) + (col.R) * cubic(x - clr_x)
+                        valII(1) = valII(1) + (col.G) * cubic(x - clr_x)
+                        valII(2) = valII(2) + (col.B) * cubic(x - clr_x)
 
-                    Next ctr_row
+                    Next ctr_col
 
-                    valI(0) = valI(0) + valII(0) * cubic(y - clr_x)
-                    valI(1) = valI(1) + valII(1) * cubic(y - clr_x)
-                    valI(2) = valI(2) + valII(2) * cubic(y - clr_x)
+                    valI(0) = valI(0) + valII(0) * cubic(y - clr_y)
+                    valI(1) = valI(1) + valII(1) * cubic(y - clr_y)
+                    valI(2) = valI(2) + valII(2) * cubic(y - clr_y)
 
-                Next ctr_col
+                Next ctr_row
 
                 ' Each channel is clamped to 0..255 on its own. The negative lobes of the kernel
                 ' can push sums past either end near strong edges.
