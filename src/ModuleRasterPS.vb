@@ -587,7 +587,6 @@ Module ModuleRasterPS
             ' ---------------------------------------
             Dim vmax, vmin, delta As Integer
             Dim h As Double
-            Dim amax As Double = 255
             Dim hue, sat, val As Double
 
 
@@ -1658,7 +1657,7 @@ Module ModuleRasterPS
                     For i = 1 To 3
                         ' The sum of nine values is divided and rounded: 1000 / 9 = 111.1 gives
                         ' 111.
-                        a(i) = Int(Math.Round(flt(i) / 9))
+                        a(i) = Math.Round(flt(i) / 9)
                     Next i
 
                     ' new color
@@ -1720,7 +1719,6 @@ Module ModuleRasterPS
                 Hround3(1, 0) = 0.125 : Hround3(1, 1) = 0.2 : Hround3(1, 2) = 0.125
                 Hround3(2, 0) = 0.075 : Hround3(2, 1) = 0.125 : Hround3(2, 2) = 0.075
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hround3
             ElseIf filnum = enumWeightFilter.GaussFilter_3x3 Then
                 filsize = 2 : filscal = 6
@@ -1729,7 +1727,6 @@ Module ModuleRasterPS
                 Hgauss3(1, 0) = 1.0 : Hgauss3(1, 1) = 2.0 : Hgauss3(1, 2) = 1.0
                 Hgauss3(2, 0) = 0.0 : Hgauss3(2, 1) = 1.0 : Hgauss3(2, 2) = 0.0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hgauss3
             ElseIf filnum = enumWeightFilter.LaplaceFilter_3x3 Then
                 ' The Laplace kernels sum to 0, so filscal 0 skips the division; negative
@@ -1740,7 +1737,6 @@ Module ModuleRasterPS
                 Hlaplace3(1, 0) = 1.0 : Hlaplace3(1, 1) = -4.0 : Hlaplace3(1, 2) = 1.0
                 Hlaplace3(2, 0) = 0.0 : Hlaplace3(2, 1) = 1.0 : Hlaplace3(2, 2) = 0.0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hlaplace3
             ElseIf filnum = enumWeightFilter.GaussFilter_5x5 Then
                 filsize = 4 : filscal = 57
@@ -1751,7 +1747,6 @@ Module ModuleRasterPS
                 Hgauss5(3, 0) = 1 : Hgauss5(3, 1) = 3 : Hgauss5(3, 2) = 5 : Hgauss5(3, 3) = 3 : Hgauss5(3, 4) = 1
                 Hgauss5(4, 0) = 0 : Hgauss5(4, 1) = 1 : Hgauss5(4, 2) = 2 : Hgauss5(4, 3) = 1 : Hgauss5(4, 4) = 0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hgauss5
             ElseIf filnum = enumWeightFilter.LaplaceFilter_5x5 Then
                 filsize = 4 : filscal = 0
@@ -1762,7 +1757,6 @@ Module ModuleRasterPS
                 Hlaplace5(3, 0) = 0 : Hlaplace5(3, 1) = -1 : Hlaplace5(3, 2) = -2 : Hlaplace5(3, 3) = -1 : Hlaplace5(3, 4) = 0
                 Hlaplace5(4, 0) = 0 : Hlaplace5(4, 1) = 0 : Hlaplace5(4, 2) = -1 : Hlaplace5(4, 3) = 0 : Hlaplace5(4, 4) = 0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hlaplace5
             Else
                 ' Fallback for unknown numbers: eight weights of 0.1 and a centre of 0.2, summing
@@ -1773,7 +1767,6 @@ Module ModuleRasterPS
                 Hround3(1, 0) = 0.1 : Hround3(1, 1) = 0.2 : Hround3(1, 2) = 0.1
                 Hround3(2, 0) = 0.1 : Hround3(2, 1) = 0.1 : Hround3(2, 2) = 0.1
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hround3
             End If
 
@@ -1797,9 +1790,9 @@ Module ModuleRasterPS
 
                     For i = 1 To 3
                         If filscal <> 0 Then
-                            a(i) = Int(Math.Round(flt(i) / filscal))
+                            a(i) = Math.Round(flt(i) / filscal)
                         Else
-                            a(i) = Convert.ToInt32(Int(Math.Round(flt(i))))
+                            a(i) = flt(i)
                         End If
 
                         If (a(i) > amax) Then a(i) = amax
@@ -2070,7 +2063,6 @@ Module ModuleRasterPS
                 HSOBEL_horizonMask(1, 0) = -2.0 : HSOBEL_horizonMask(1, 1) = 0.0 : HSOBEL_horizonMask(1, 2) = 2.0
                 HSOBEL_horizonMask(2, 0) = -1.0 : HSOBEL_horizonMask(2, 1) = 0.0 : HSOBEL_horizonMask(2, 2) = 1.0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = HSOBEL_horizonMask
             ElseIf filnum = enumGradFilter.PrewittFilter_3x3 Then
                 filsize = 2 : filscal = 0
@@ -2079,7 +2071,6 @@ Module ModuleRasterPS
                 Hprewitt(1, 0) = -1.0 : Hprewitt(1, 1) = 0.0 : Hprewitt(1, 2) = 1.0
                 Hprewitt(2, 0) = -1.0 : Hprewitt(2, 1) = 0.0 : Hprewitt(2, 2) = 1.0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hprewitt
             Else
                 filsize = 2 : filscal = 0
@@ -2088,7 +2079,6 @@ Module ModuleRasterPS
                 HSOBEL_horizonMask(1, 0) = -2.0 : HSOBEL_horizonMask(1, 1) = 0.0 : HSOBEL_horizonMask(1, 2) = 2.0
                 HSOBEL_horizonMask(2, 0) = -1.0 : HSOBEL_horizonMask(2, 1) = 0.0 : HSOBEL_horizonMask(2, 2) = 1.0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = HSOBEL_horizonMask
             End If
 
@@ -2195,7 +2185,6 @@ Module ModuleRasterPS
                 Hsquare3(1, 0) = 1 : Hsquare3(1, 1) = 1 : Hsquare3(1, 2) = 1
                 Hsquare3(2, 0) = 0 : Hsquare3(2, 1) = 1 : Hsquare3(2, 2) = 0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hsquare3
             ElseIf filnum = enumMorphFilter.Neighbourhood8_3x3 Then
                 filsize = 2 : filelems = 9
@@ -2204,7 +2193,6 @@ Module ModuleRasterPS
                 Hround3(1, 0) = 1 : Hround3(1, 1) = 1 : Hround3(1, 2) = 1
                 Hround3(2, 0) = 1 : Hround3(2, 1) = 1 : Hround3(2, 2) = 1
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hround3
             ElseIf filnum = enumMorphFilter.DiskFormedFilter_5x5 Then
                 filsize = 4 : filelems = 9
@@ -2215,7 +2203,6 @@ Module ModuleRasterPS
                 Hdiskformed5(3, 0) = 1 : Hdiskformed5(3, 1) = 1 : Hdiskformed5(3, 2) = 1 : Hdiskformed5(3, 3) = 1 : Hdiskformed5(3, 4) = 1
                 Hdiskformed5(4, 0) = 0 : Hdiskformed5(4, 1) = 1 : Hdiskformed5(4, 2) = 1 : Hdiskformed5(4, 3) = 1 : Hdiskformed5(4, 4) = 0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hdiskformed5
             Else
                 filsize = 2 : filelems = 5
@@ -2224,7 +2211,6 @@ Module ModuleRasterPS
                 Hround3(1, 0) = 1 : Hround3(1, 1) = 1 : Hround3(1, 2) = 1
                 Hround3(2, 0) = 0 : Hround3(2, 1) = 1 : Hround3(2, 2) = 0
 
-                hfil = New Double(filsize, filsize) {}
                 hfil = Hround3
             End If
 
